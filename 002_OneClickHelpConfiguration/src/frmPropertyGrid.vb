@@ -113,10 +113,10 @@ Public Class frmPropertyGrid
 
                 If myNodeList.Count <> 0 And myNodeList IsNot Nothing Then
                     For j As Integer = 0 To myNodeList.Count - 1
-                        Dim attrKey = myNodeList(j).Attributes.Item("key")
-                        Dim attrValue = myNodeList(j).Attributes.Item("value")
-                        Dim attrDescription = myNodeList(j).Attributes.Item("description")
-                        Dim attrType = myNodeList(j).Attributes.Item("type")
+                        Dim attrKey = myNodeList(j).Attributes("key")
+                        Dim attrValue = myNodeList(j).Attributes("value")
+                        Dim attrDescription = myNodeList(j).Attributes("description")
+                        Dim attrType = myNodeList(j).Attributes("type")
                         If attrKey IsNot Nothing AndAlso attrValue IsNot Nothing Then
                             If attrDescription Is Nothing Then attrDescription = attrKey
                             ' Keys are matched by exact, case-sensitive name, whatever section
@@ -195,6 +195,10 @@ Public Class frmPropertyGrid
                                 Case "HeaderFile" : Me.Project.HeaderFile = attrValue.Value.ToString
                                 Case "FooterFile" : Me.Project.FooterFile = attrValue.Value.ToString
                                 Case "RelativePathToCss" : Me.Project.RelativePathToCss = attrValue.Value.ToString
+                                Case "Branding" : Me.Project.Branding = CBool(attrValue.Value.ToString)
+                                Case "Version" : Me.Project.Version = attrValue.Value.ToString
+                                Case "Vendor" : Me.Project.Vendor = attrValue.Value.ToString
+                                Case "Product" : Me.Project.Product = attrValue.Value.ToString
                             End Select
                         End If
                     Next
@@ -420,6 +424,33 @@ Public Class frmPropertyGrid
             Catch ex As Exception
                 sof.SectionElement = "configuration//BackHomeNext"
                 sof.Add("Navigation", CStr(Project.Navigation), "", "")
+            End Try
+
+            ' Секция Help3: ключи создаются, если их нет.
+            sof.APPSETTINGS_ELEMENT = "configuration//Help3"
+            Try
+                sof.Update("Branding", CStr(Project.Branding))
+            Catch ex As Exception
+                sof.SectionElement = "configuration//Help3"
+                sof.Add("Branding", CStr(Project.Branding), "", "")
+            End Try
+            Try
+                sof.Update("Version", Project.Version)
+            Catch ex As Exception
+                sof.SectionElement = "configuration//Help3"
+                sof.Add("Version", Project.Version, "", "")
+            End Try
+            Try
+                sof.Update("Vendor", Project.Vendor)
+            Catch ex As Exception
+                sof.SectionElement = "configuration//Help3"
+                sof.Add("Vendor", Project.Vendor, "", "")
+            End Try
+            Try
+                sof.Update("Product", Project.Product)
+            Catch ex As Exception
+                sof.SectionElement = "configuration//Help3"
+                sof.Add("Product", Project.Product, "", "")
             End Try
 
             ' Project.IsDirty is cleared only after sof.Save returns without an exception.

@@ -283,10 +283,11 @@ Namespace Global.EvlevikRetail.Common.IO
             Return link.ToString
         End Function
 
-        ''' <summary>path with levels folders taken off its end.</summary>
+        ''' <summary>path with levels folders taken off its end, written with "\" separators.</summary>
         Public Shared Function BackToRoot(ByVal path As String, ByVal levels As Integer) As String
+            path = path.Replace("/", "\")
             For i As Integer = 1 To levels
-                Dim cut As Integer = path.TrimEnd("\"c, "/"c).LastIndexOfAny(New Char() {"\"c, "/"c})
+                Dim cut As Integer = path.TrimEnd("\"c).LastIndexOf("\"c)
                 If cut < 0 Then Exit For
                 path = path.Substring(0, cut)
             Next

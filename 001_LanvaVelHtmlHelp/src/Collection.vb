@@ -180,7 +180,7 @@ Public Class Collection
                 hhp &= Path.GetFileName(items(i).ToString) & Environment.NewLine
             Next
 
-            Dim newListTopics = Strings.RemoveEmptyLinesFromArray(Strings.ArrayListToArray(items), False)
+            Dim newListTopics = EvlevikRetail.Common.Helper.Strings.RemoveEmptyLinesFromArray(EvlevikRetail.Common.Helper.Strings.ArrayListToArray(items), False)
 
             ' This error is raised inside the Try, so it reaches the caller wrapped with the
             ' project path.
@@ -194,8 +194,8 @@ Public Class Collection
             Try
                 ' Any failure while parsing or sorting is swallowed, and the topics then keep the
                 ' order in which they were listed.
-                _sortList = Strings.StringToArray(_ChmCollectionSortList, ",", " ")
-                Strings.SortByList(newListTopics, _sortList, "")
+                _sortList = EvlevikRetail.Common.Helper.Strings.StringToArray(_ChmCollectionSortList, ",", " ")
+                EvlevikRetail.Common.Helper.Strings.SortByList(newListTopics, _sortList, "")
             Catch ex As Exception
             End Try
 

@@ -1,12 +1,12 @@
 Option Compare Text
 Imports System.Collections.Generic
 Imports System.Threading.Thread
-Imports BorlasRetail.Common
-Imports BorlasRetail.Common.Logger
+Imports EvlevikRetail.Common
+Imports EvlevikRetail.Common.Logger
 Imports System.Reflection
 Imports System.IO
 
-Imports BorlasRetail.Common.IO
+Imports EvlevikRetail.Common.IO
 Imports System.Windows.Forms
 Imports OneClickHelp.Configurator
 Partial Public Class HelpWare

@@ -4,13 +4,13 @@ Imports System.Collections
 Imports System.IO
 Imports System.Text
 Imports System.Threading
-Imports BorlasRetail.Common
-Imports BorlasRetail.Common.Logger
-Imports BorlasRetail.Common.Shell
-Imports BorlasRetail.Common.Api
-Imports BorlasRetail.Common.IO
-Imports BorlasRetail.Common.Text
-Imports BorlasRetail.Common.Xml
+Imports EvlevikRetail.Common
+Imports EvlevikRetail.Common.Logger
+Imports EvlevikRetail.Common.Shell
+Imports EvlevikRetail.Common.Api
+Imports EvlevikRetail.Common.IO
+Imports EvlevikRetail.Common.Text
+Imports EvlevikRetail.Common.Xml
 Imports BaseRegLicense
 
 Partial Public Class HelpWare

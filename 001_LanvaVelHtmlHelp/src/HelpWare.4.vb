@@ -2,7 +2,7 @@ Option Compare Text
 
 Imports System.Drawing.Imaging
 Imports System.IO
-Imports BorlasRetail.Common.IO
+Imports EvlevikRetail.Common.IO
 
 Partial Public Class HelpWare
 #Region "Properties"
@@ -194,7 +194,7 @@ Partial Public Class HelpWare
             Throw New Exception("Error in " & "HelpWare.PutResorcesToCss" & " " & ControlChars.NewLine & _
                 "details : " & ControlChars.NewLine & _
                 "projectPath = " & projectPath.ToString & ControlChars.NewLine & _
-                BorlasRetail.Common.Logger.FixIt.ErrorDetails(ex))
+                EvlevikRetail.Common.Logger.FixIt.ErrorDetails(ex))
         End Try
     End Function
     ''' <summary>
@@ -207,11 +207,11 @@ Partial Public Class HelpWare
         If arrBooksPages Is Nothing OrElse arrBooksPages.Count = 0 Then Return False
         Dim i As Integer
         'Init
-        Dim sS As BorlasRetail.Common.IO.Streams = Nothing
+        Dim sS As EvlevikRetail.Common.IO.Streams = Nothing
         'Checks
         If arrBooksPages Is Nothing OrElse arrBooksPages.Count = 0 Then Return False
         Try
-            sS = New BorlasRetail.Common.IO.Streams
+            sS = New EvlevikRetail.Common.IO.Streams
             'Set the project title
             'Update the index file
             index = index.Replace("|TITLE|", m_title)
@@ -226,7 +226,7 @@ Partial Public Class HelpWare
                 If FilesAndDir.FileToString(Common.m_projectPath & "\index.html", 2, "") _
                 .IndexOf("<meta content=OneClickHelpIndex name=1ch_index>") <= 1 Then GoTo NextIndexFile
             End If
-            sS.StringBuilderToFile(sb, Common.m_projectPath & "\index.html", BorlasRetail.Common.Coding.Encode.ASCII, Nothing)
+            sS.StringBuilderToFile(sb, Common.m_projectPath & "\index.html", EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
             GoTo EndOfUpdate
 NextIndexFile:
             ' index1.html to index1000.html are tried in turn, and the first one that is missing
@@ -237,7 +237,7 @@ NextIndexFile:
                     If FilesAndDir.FileToString(Common.m_projectPath & "\index" & CStr(i) & ".html", 2, "") _
                     .IndexOf("<meta content=OneClickHelpIndex name=1ch_index>") <= 1 Then Continue For
                 End If
-                sS.StringBuilderToFile(sb, Common.m_projectPath & "\index" & CStr(i) & ".html", BorlasRetail.Common.Coding.Encode.ASCII, Nothing)
+                sS.StringBuilderToFile(sb, Common.m_projectPath & "\index" & CStr(i) & ".html", EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
                 Exit For
             Next
 EndOfUpdate:
@@ -281,16 +281,16 @@ EndOfUpdate:
                 End If
             Next
             'Put contents file
-            sS = New BorlasRetail.Common.IO.Streams
+            sS = New EvlevikRetail.Common.IO.Streams
             ' contentsFile must already hold the target path before this runs.
-            sS.StringBuilderToFile(s, contentsFile, BorlasRetail.Common.Coding.Encode.ASCII, Nothing)
+            sS.StringBuilderToFile(s, contentsFile, EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
             'Success
             Return True
         Catch ex As Exception
             Throw New Exception("Error in " & "HelpWare.BuildWebProject" & " " & ControlChars.NewLine & _
                 "details : " & ControlChars.NewLine & _
                 "arrBooksPages " & ControlChars.NewLine & _
-                BorlasRetail.Common.Logger.FixIt.ErrorDetails(ex))
+                EvlevikRetail.Common.Logger.FixIt.ErrorDetails(ex))
         Finally
             If sS IsNot Nothing Then sS = Nothing
         End Try

@@ -4,12 +4,12 @@ Option Compare Text
 
 Imports System.IO
 Imports System.Text
-Imports BorlasRetail.Common
-Imports BorlasRetail.Common.IO
-Imports BorlasRetail.Common.Coding
-Imports BorlasRetail.Common.Registry
-Imports BorlasRetail.Common.Text
-Imports BorlasRetail.Common.Logger
+Imports EvlevikRetail.Common
+Imports EvlevikRetail.Common.IO
+Imports EvlevikRetail.Common.Coding
+Imports EvlevikRetail.Common.Registry
+Imports EvlevikRetail.Common.Text
+Imports EvlevikRetail.Common.Logger
 
 #End Region
 
@@ -47,7 +47,7 @@ Partial Public Class HelpWare
 
                 'declaration
                 Dim i As Integer
-                Dim objStreams As New BorlasRetail.Common.IO.Streams
+                Dim objStreams As New EvlevikRetail.Common.IO.Streams
 
                 'save the index file
                 Dim sbIndex As New System.Text.StringBuilder(index)
@@ -66,7 +66,7 @@ Partial Public Class HelpWare
                         ' written.
                         If Not System.IO.File.Exists(m_projectPath & "\index" & n & ".html") OrElse _
                             FilesAndDir.FileToString(m_projectPath & "\index" & n & ".html", 2, "").IndexOf("<meta content=OneClickHelpIndex name=1ch_index>") > 1 Then
-                            objStreams.StringBuilderToFile(sbIndex, m_projectPath & "\index" & n & ".html", BorlasRetail.Common.Coding.Encode.UTF8)
+                            objStreams.StringBuilderToFile(sbIndex, m_projectPath & "\index" & n & ".html", EvlevikRetail.Common.Coding.Encode.UTF8)
                             Exit For
                         End If
 
@@ -74,7 +74,7 @@ Partial Public Class HelpWare
 
                 Else
 
-                    objStreams.StringBuilderToFile(sbIndex, m_projectPath & "\index.html", BorlasRetail.Common.Coding.Encode.UTF8)
+                    objStreams.StringBuilderToFile(sbIndex, m_projectPath & "\index.html", EvlevikRetail.Common.Coding.Encode.UTF8)
 
                 End If
 
@@ -171,7 +171,7 @@ Partial Public Class HelpWare
         Dim ht As New Hashtable
         Dim k As Integer
         Dim levelOut As Integer = 0
-        Dim objStreams As New BorlasRetail.Common.IO.Streams
+        Dim objStreams As New EvlevikRetail.Common.IO.Streams
 
         'declaration aspxTree.htm and siteMap file
         Dim bufferAspxTree As String = ""

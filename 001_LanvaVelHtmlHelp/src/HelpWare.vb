@@ -20,7 +20,6 @@ Partial Public Class HelpWare
     Private bookType As Boolean = False
     Private bookTypeHtml As Boolean = False
 
-    Public Const HtmlReference As String = "\s*(src|background)\s*=\s*(.*?(\n|""\s|'\s|>|\sheight=|\swidth=|\sstyle=|sborder=))|\s(href)\s*=\s*(.*?(\#|"".*?""|""\s|'\s|>|\sh|\sw))"
 
     ''' <summary>
     ''' |FolderName| is a placeholder, and the Local value is left empty.
@@ -53,8 +52,8 @@ Partial Public Class HelpWare
     Dim siteMapSection As String = "   <url>" + System.Environment.NewLine + "      <loc>http</loc>" + System.Environment.NewLine + "      <lastmod>date</lastmod>" + System.Environment.NewLine + "      <changefreq>monthly</changefreq>" + System.Environment.NewLine + "   </url>"
     Dim siteMapfooter As String = vbCrLf + "</urlset>"
 
-    Private Strings As New StringsEn()
-    Private Errors As New ErrorsEn()
+    Private Strings As Object = New StringsEn()
+    Private Errors As Object = New ErrorsEn()
 
     Private _backgroundWorker1 As System.ComponentModel.BackgroundWorker
 

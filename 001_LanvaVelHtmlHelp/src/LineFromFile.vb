@@ -1,5 +1,5 @@
-Imports BorlasRetail.Common
-Imports Constants = BorlasRetail.Common.Logger.Constants
+Imports EvlevikRetail.Common
+Imports Constants = EvlevikRetail.Common.Logger.Constants
 
 Public Class LineFromFile
 
@@ -52,7 +52,7 @@ Public Class LineFromFile
         If i >= arrBooksPages.Count Then
             i = 0
         End If
-        arr = BorlasRetail.Common.IO.FilesAndDir.FileToArray(m_projectPath & "\" & arrBooksPages(i).url, vbCrLf, BorlasRetail.Common.IO.FilesAndDir.Codes.UTF8)
+        arr = EvlevikRetail.Common.IO.FilesAndDir.FileToArray(m_projectPath & "\" & arrBooksPages(i).url, vbCrLf, EvlevikRetail.Common.IO.FilesAndDir.Codes.UTF8)
         ' The line number is 1-based and stays the same across files, so a shorter file throws
         ' here.
         txtLine.Text = arr(CInt(txtLineNumber.Text) - 1)

@@ -1,0 +1,2 @@
+// Tree data of the web output; the build writes it anew from the contents.
+foldersTree = gFld("Contents", "", 1);

@@ -1,0 +1,2 @@
+// Browser facts for the tree script.
+var ua = navigator.userAgent.toLowerCase();

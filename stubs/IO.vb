@@ -99,9 +99,10 @@ Namespace Global.EvlevikRetail.Common.IO
             Return WriteEncodedFile(path, text, encoding, append, err)
         End Function
 
-        ''' <summary>Writes or appends the text in the encoding; a failure is returned in err.</summary>
+        ''' <summary>Writes or appends the text in the encoding, making the folder when missing; a failure is returned in err.</summary>
         Public Shared Function WriteEncodedFile(ByVal path As String, ByVal text As String, ByVal encoding As Encoding, ByVal append As Boolean, ByRef err As String) As Boolean
             Try
+                Directory.CreateDirectory(System.IO.Path.GetDirectoryName(path))
                 Using writer As New StreamWriter(path, append, encoding)
                     writer.Write(text)
                 End Using

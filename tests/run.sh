@@ -3,12 +3,13 @@
 # is "N passed, N failed".
 set -uo pipefail
 cd "$(dirname "$0")/.."
-dotnet build OneClickHelp.sln -nologo -v quiet || exit 1
+dotnet build OneClickHelp.sln -nologo -v quiet -clp:ErrorsOnly || exit 1
 runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472" -name xunit.console.exe | head -1)
 export MONO_IOMAP=all PATH="$PWD/stubs/bin:$PATH"
-xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow 2>&1 | tee /tmp/1ch-test-output.txt
+output=$(mktemp)
+xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow 2>&1 | tee "$output"
 status=${PIPESTATUS[0]}
-line=$(grep -E "Total: [0-9]+" /tmp/1ch-test-output.txt | tail -1)
+line=$(grep -aE "Total: [0-9]+" "$output" | tail -1)
 total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line")
 errors=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line"); skipped=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
 if [ -z "$line" ]; then echo "0 passed, 1 failed"; exit 1; fi

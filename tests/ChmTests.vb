@@ -86,4 +86,92 @@ Public Class ChmTests
         help.CompileChm(folder & "\site\Guide.hhp")
         Assert.True(New FileInfo(folder & "\site\Guide.chm").Length > 0)
     End Sub
+
+    <Fact>
+    Public Sub L10_CreateChmCollectionMergesTheChmFilesInSortedOrder()
+        Page(folder & "\site\default.htm", "Home")
+        Build(folder & "\site", New OneClickHelp.Configuration.PropertyGrid)
+        UseProgram(folder, "hhc.exe", Path.Combine(StubsBin(), "hhc.exe"))
+        Call New HelpWare().CompileChm(folder & "\site\Guide.hhp")
+        Directory.CreateDirectory(folder & "\books")
+        System.IO.File.Copy(folder & "\site\Guide.chm", folder & "\books\alpha.chm")
+        System.IO.File.Copy(folder & "\site\Guide.chm", folder & "\books\beta.chm")
+
+        Dim settings As New OneClickHelp.Configuration.PropertyGrid With {.ChmCollectionSortList = "beta, alpha"}
+        Dim hhp As String = New Collection(folder & "\books", "Books", "0x409 English (United States)", settings).CreateChmCollection(folder & "\books")
+
+        Assert.Contains("[MERGE FILES]" & Environment.NewLine & "alpha.chm" & Environment.NewLine & "beta.chm", hhp)
+        Assert.Contains("Default topic=CollectionMaster.htm", hhp)
+        Dim hhc As String = System.IO.File.ReadAllText(folder & "\books\CollectionMaster.hhc")
+        Assert.True(hhc.IndexOf("beta.chm::\beta.hhc") < hhc.IndexOf("alpha.chm::\alpha.hhc") AndAlso hhc.IndexOf("beta.chm::") > 0)
+        Assert.Contains("value=""CollectionMaster.htm""", System.IO.File.ReadAllText(folder & "\books\CollectionMaster.hhk"))
+        Assert.Contains("alpha" & vbCrLf & "<br>", System.IO.File.ReadAllText(folder & "\books\CollectionMaster.htm"))
+        Assert.True(System.IO.File.Exists(folder & "\books\CollectionMaster.chm"))
+    End Sub
+
+    <Fact>
+    Public Sub ACollectionNeedsAnExistingFolderWithChmFiles()
+        Directory.CreateDirectory(folder & "\empty")
+        Dim settings As New OneClickHelp.Configuration.PropertyGrid
+        Dim empty = Assert.Throws(Of Exception)(Function() New Collection(folder & "\empty", "Books", "0x409", settings).CreateChmCollection(folder & "\empty"))
+        Assert.Contains("No files to create a collection", empty.Message)
+        Assert.Contains("projectPath = " & folder & "\empty", empty.Message)
+        Dim missing = Assert.Throws(Of Exception)(Function() New Collection(folder & "\none", "Books", "0x409", settings).CreateChmCollection(folder & "\none"))
+        Assert.Equal(folder & "\none - Directory not exists!", missing.Message)
+    End Sub
+
+    <Fact>
+    Public Sub FolderNamesHideOrLeaveOutPagesAndStartPagesChooseABooksLink()
+        Page(folder & "\site\default.htm", "Home")
+        Page(folder & "\site\hidden.htm", "Hidden")
+        Page(folder & "\site\extra.htm", "Extra")
+        Page(folder & "\site\single\only.htm", "Only")
+        Page(folder & "\site\book\one.htm", "One")
+        Page(folder & "\site\book\start.htm", "Start")
+        System.IO.File.WriteAllText(folder & "\site\_FolderName.txt", "hidden.htm""?" & vbCrLf & "extra.htm""-" & vbCrLf & "book""Chapter" & vbCrLf)
+        Build(folder & "\site", New OneClickHelp.Configuration.PropertyGrid, 0, "start.htm")
+
+        Dim contents As String = Entries(folder & "\site\Guide.hhc")
+        Assert.Contains("Chapter=book\start.htm;<UL>;One=book\one.htm;</UL>;", contents)
+        Assert.Contains("single=single\only.htm;", contents)
+        Assert.DoesNotContain("single=single\only.htm;<UL>", contents)
+        Assert.DoesNotContain("hidden.htm", contents)
+        Assert.DoesNotContain("extra.htm", contents)
+        Dim files As String = System.IO.File.ReadAllText(folder & "\site\Guide.hhp")
+        Assert.Contains("extra.htm", files)
+        Assert.DoesNotContain("hidden.htm", files)
+    End Sub
+
+    <Fact>
+    Public Sub AFolderWithASpaceIsRenamedAndTheLinksToItRewritten()
+        Page(folder & "\site\default.htm", "Home", "<a href=""My%20Docs/a.htm"">A</a>")
+        Page(folder & "\site\My Docs\a.htm", "Alpha")
+        Page(folder & "\site\My Docs\b.htm", "Beta")
+        Build(folder & "\site", New OneClickHelp.Configuration.PropertyGrid)
+        Assert.True(Directory.Exists(folder & "\site\My_Docs"))
+        Assert.False(Directory.Exists(folder & "\site\My Docs"))
+        Assert.Contains("href=""My_Docs/a.htm""", System.IO.File.ReadAllText(folder & "\site\default.htm"))
+        Assert.Contains("My_Docs\b.htm", System.IO.File.ReadAllText(folder & "\site\Guide.hhp"))
+    End Sub
+
+    <Theory>
+    <InlineData("echo Compilation failed", False)>
+    <InlineData("echo broken >&2", True)>
+    Public Sub TheCompilersReportFailsTheCompilationOnlyThroughErrorOutput(ByVal script As String, ByVal throws As Boolean)
+        Dim compiler As String = Path.Combine(folder, "hhc.exe")
+        System.IO.File.WriteAllText(compiler, "#!/bin/sh" & vbLf & script & vbLf)
+        Process.Start("chmod", "+x " & compiler).WaitForExit()
+        UseProgram(folder, "hhc.exe", compiler)
+        Dim reported As New IO.StringWriter
+        Dim oldError As IO.TextWriter = Console.Error
+        Console.SetError(reported)
+        Try
+            Dim ex As Exception = Record.Exception(Sub() Call New HelpWare().CompileChm(folder & "\p.hhp"))
+            Assert.Equal(throws, ex IsNot Nothing)
+            If throws Then Assert.Contains("broken", ex.Message)
+            Assert.Contains(If(throws, "broken", "Errors found"), reported.ToString)
+        Finally
+            Console.SetError(oldError)
+        End Try
+    End Sub
 End Class

@@ -51,7 +51,7 @@ Public Class ChmTests
     <Fact>
     Public Sub L2_BuildChmFilesWritesTheProjectContentsAndIndexOfAPageTree()
         Dim export As String = SplitTests.WriteExport(folder, SplitTests.Body)
-        Dim settings = SplitTests.Settings(folder & "\proj", export)
+        Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
         Dim project As String = SplitTests.Split(folder, settings, export)
         settings.Jump1Url = "http://example.org/"
         settings.Jump1Text = "Site"
@@ -81,7 +81,7 @@ Public Class ChmTests
         Page(folder & "\site\default.htm", "Home")
         Page(folder & "\site\guide\a.htm", "Alpha")
         Page(folder & "\site\guide\b.htm", "Beta")
-        Dim help As HelpWare = Build(folder & "\site", New OneClickHelp.Configuration.PropertyGrid)
+        Dim help As HelpWare = Build(Path.Combine(folder, "site"), New OneClickHelp.Configuration.PropertyGrid)
         UseProgram(folder, "hhc.exe", Path.Combine(StubsBin(), "hhc.exe"))
         help.CompileChm(folder & "\site\Guide.hhp")
         Assert.True(New FileInfo(folder & "\site\Guide.chm").Length > 0)
@@ -90,7 +90,7 @@ Public Class ChmTests
     <Fact>
     Public Sub L10_CreateChmCollectionMergesTheChmFilesInSortedOrder()
         Page(folder & "\site\default.htm", "Home")
-        Build(folder & "\site", New OneClickHelp.Configuration.PropertyGrid)
+        Build(Path.Combine(folder, "site"), New OneClickHelp.Configuration.PropertyGrid)
         UseProgram(folder, "hhc.exe", Path.Combine(StubsBin(), "hhc.exe"))
         Call New HelpWare().CompileChm(folder & "\site\Guide.hhp")
         Directory.CreateDirectory(folder & "\books")
@@ -129,7 +129,7 @@ Public Class ChmTests
         Page(folder & "\site\book\one.htm", "One")
         Page(folder & "\site\book\start.htm", "Start")
         System.IO.File.WriteAllText(folder & "\site\_FolderName.txt", "hidden.htm""?" & vbCrLf & "extra.htm""-" & vbCrLf & "book""Chapter" & vbCrLf)
-        Build(folder & "\site", New OneClickHelp.Configuration.PropertyGrid, 0, "start.htm")
+        Build(Path.Combine(folder, "site"), New OneClickHelp.Configuration.PropertyGrid, 0, "start.htm")
 
         Dim contents As String = Entries(folder & "\site\Guide.hhc")
         Assert.Contains("Chapter=book\start.htm;<UL>;One=book\one.htm;</UL>;", contents)
@@ -147,7 +147,7 @@ Public Class ChmTests
         Page(folder & "\site\default.htm", "Home", "<a href=""My%20Docs/a.htm"">A</a>")
         Page(folder & "\site\My Docs\a.htm", "Alpha")
         Page(folder & "\site\My Docs\b.htm", "Beta")
-        Build(folder & "\site", New OneClickHelp.Configuration.PropertyGrid)
+        Build(Path.Combine(folder, "site"), New OneClickHelp.Configuration.PropertyGrid)
         Assert.True(Directory.Exists(folder & "\site\My_Docs"))
         Assert.False(Directory.Exists(folder & "\site\My Docs"))
         Assert.Contains("href=""My_Docs/a.htm""", System.IO.File.ReadAllText(folder & "\site\default.htm"))

@@ -37,10 +37,13 @@ Public Class SplitTests
             .LengthNodeName = 10, .AliasHhp = True, .BookType = True, .startPages = "default.htm"}
     End Function
 
-    ''' <summary>Splits the export into folder\project (joined with "\" as the library joins paths).</summary>
+    ''' <summary>
+    ''' Splits the export into the project folder of the settings. The splitter takes the part
+    ''' after the last "\" as the folder's name, so it gets parent\name.
+    ''' </summary>
     Friend Shared Function Split(ByVal folder As String, ByVal settings As OneClickHelp.Configuration.PropertyGrid, ByVal export As String) As String
         Dim project As String = settings.ProjectPath
-        Dim splitter As New WordHtmlToHtmls(project, "", settings)
+        Dim splitter As New WordHtmlToHtmls(Path.GetDirectoryName(project) & "\" & Path.GetFileName(project), "", settings)
         splitter.Split(export, 2, "")
         Return project
     End Function
@@ -52,7 +55,7 @@ Public Class SplitTests
     <Fact>
     Public Sub L1_SplitWritesThePageTreeWithItsSectionsAndResolvedLinks()
         Dim export As String = WriteExport(folder, Body)
-        Dim project As String = Split(folder, Settings(folder & "\proj", export), export)
+        Dim project As String = Split(folder, Settings(Path.Combine(folder, "proj"), export), export)
 
         Assert.Equal("", WordHtmlToHtmls.Bugs)
         For Each page As String In {"default.htm", "h1_a_INSTALLATI\p1_installation.htm", "h1_a_INSTALLATI\h2_a_REQUIREMEN\p1_requirements.htm",
@@ -83,7 +86,7 @@ Public Class SplitTests
     <Fact>
     Public Sub ADocumentWithoutH1WritesNoPageAndSaysSoInBugs()
         Dim export As String = WriteExport(folder, "<h2>Only a second level</h2><p>Text</p>")
-        Dim project As String = Split(folder, Settings(folder & "\proj", export), export)
+        Dim project As String = Split(folder, Settings(Path.Combine(folder, "proj"), export), export)
         Assert.Equal(export & StringsEn.Split_1, WordHtmlToHtmls.Bugs)
         Assert.Empty(Directory.GetFiles(project, "*.htm", SearchOption.AllDirectories))
     End Sub
@@ -91,7 +94,7 @@ Public Class SplitTests
     <Fact>
     Public Sub LengthNodeNameAndLengthFileNameCutNames()
         Dim export As String = WriteExport(folder, Body)
-        Dim settings = SplitTests.Settings(folder & "\proj", export)
+        Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
         settings.LengthNodeName = 4
         settings.LengthFileName = 5
         Dim project As String = Split(folder, settings, export)
@@ -102,7 +105,7 @@ Public Class SplitTests
     <Fact>
     Public Sub SpanTagRemovesSpanLangAndStyleReplacementRenamesTheParagraph()
         Dim export As String = WriteExport(folder, Body)
-        Dim settings = SplitTests.Settings(folder & "\proj", export)
+        Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
         settings.SpanTag = True
         settings.StyleReplacement = "note-blockquote"
         Dim project As String = Split(folder, settings, export)

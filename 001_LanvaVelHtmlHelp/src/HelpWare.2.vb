@@ -210,6 +210,8 @@ Partial Public Class HelpWare
             Select Case Common.Project.TypeCompiledHelp
                 Case "HTML"
                     BuildWwwProject(arrBooksPages)
+                Case "Help3"
+                    BuildHelp3(arrBooksPages)
                 Case "ASPX"
                     BuildAspxTree(arrBooksPages, Common.Project.SiteMap)
                     BuildAspxFiles(arrBooksPages)

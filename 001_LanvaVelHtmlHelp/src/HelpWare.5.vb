@@ -412,6 +412,7 @@ Partial Public Class HelpWare
                     FilesAndDir.DeleteDir(System.IO.Path.GetDirectoryName(m_projectPath & "\" & CType(arrBooksPages.Item(i), booksPages).url), True)
                 End If
             Next
+            Return True
 
         Catch ex As Exception
             Dim nameFunc As String = System.Reflection.MethodBase.GetCurrentMethod.Name
@@ -429,7 +430,7 @@ Partial Public Class HelpWare
     ''' Rewrites each listed page in place, filling varId, varTocO and varTocP and turning links
     ''' to other listed pages into ms-xhelp ids.
     ''' </summary>
-    Public Function BuildHelp3(ByVal arrBokkPages As ArrayList) As Boolean
+    Public Function BuildHelp3(ByVal arrBooksPages As ArrayList) As Boolean
 
         Dim ht As String = "" 'save every html object
         Dim oldTocO As String = "" 'contain old tocO
@@ -538,7 +539,7 @@ Partial Public Class HelpWare
 
         Next
 
-
+        Return True
     End Function
 
 

@@ -23,7 +23,7 @@ Partial Public Class HelpWare
             arr = url.Split("\"c)
             kol = arr.Count - 1
             For i = 0 To kol
-                value = Path.GetDirectoryName(value)
+                value = Replace(Path.GetDirectoryName(value), "/", "\")
                 ' GetDirectoryName of the root returns Nothing, which equals "" here, so the root
                 ' key becomes "\".
                 If value = "" Then value = "\"

@@ -11,7 +11,7 @@ Partial Public Class HelpWare
         "<script type=""text/javascript"" src=""_css/ua.js""></script><script type=""text/javascript"" src=""_css/ftiens4.js""></script>" & vbCrLf &
         "<script type=""text/javascript"" src=""_css/_tree.js""></script></head>" & vbCrLf &
         "<body><div id=""tree""></div><script type=""text/javascript"">initializeDocument();</script></body></html>"
-    Dim startTree As String = "aux1 = gFld(""|TITLE|"", """", 1)" & vbCrLf
+    Dim startTree As String = "USETEXTLINKS = 1" & vbCrLf & "aux1 = gFld(""|TITLE|"", """", 1)" & vbCrLf
     Dim bookTmp As String = "auxIND = insFld(ParentName, gFld(""Caption"", ""htmlRef"", <isOpen>))" & vbCrLf
     Dim pageTmp As String = "insDoc(ParentName, gLnk(""R"", ""Caption"", ""htmlRef""))" & vbCrLf
 

@@ -1,6 +1,6 @@
 // Contents tree of the web output. _tree.js builds it with gFld, insFld, gLnk and insDoc;
 // initializeDocument draws it into the element "tree" and opens the first page in the frame "main".
-var foldersTree, firstLink = null;
+var foldersTree, firstLink = null, USETEXTLINKS = 1;
 function gFld(name, link, open) { return { name: name, link: link, open: open == 1, children: [] }; }
 function gLnk(target, name, link) { return { name: name, link: link }; }
 function insFld(parent, folder) { parent.children.push(folder); return folder; }

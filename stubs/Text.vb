@@ -179,10 +179,12 @@ End Namespace
 Namespace Global.EvlevikRetail.Common
 
     Public Class Helper
-        ''' <summary>The path as one command-line argument: quoted when it holds a space.</summary>
+        ''' <summary>
+        ''' The path as one command-line argument. There are no short DOS names here, so the path
+        ''' is put in quotes, which also keeps its "\" from being read as escapes.
+        ''' </summary>
         Public Function GetDosPath(ByVal path As String) As String
-            If path.IndexOf(" "c) >= 0 Then Return """" & path & """"
-            Return path
+            Return """" & path & """"
         End Function
 
         Public Class Strings

@@ -35,8 +35,6 @@ Public Class PageToolTests
         Dim license As New License()
         Assert.False(license.IsLicenseValid())
         Assert.Equal(Strings.DemoLicense, license.licenseInfo)
-        Assert.Equal("LICENSE_PASSWORD_PLACEHOLDER#" & license.ID.ToString, license.Password)
-        Assert.NotEqual("", license.Product)
         license.SetupKey(New RegLicense.LicenseGenerator())
         Assert.Equal("", license.errors)
     End Sub

@@ -31,7 +31,6 @@ Namespace Global.EvlevikRetail.Common.IO
         End Enum
 
         Public Enum Codes
-            [Default] = 0
             UTF8 = 1
             SmartDetect = 2
         End Enum
@@ -64,17 +63,13 @@ Namespace Global.EvlevikRetail.Common.IO
         End Function
 
         ''' <summary>
-        ''' Reads the file; code "" or 2 detects the encoding, 0 reads it as Default, 1 as UTF-8.
+        ''' Reads the file; code 1 reads it as UTF-8, "" or 2 detects the encoding.
         ''' encodingName receives "UTF8" or "Default". A missing file gives "".
         ''' </summary>
         Public Shared Function FileToString(ByVal path As String, Optional ByVal code As String = "", Optional ByRef encodingName As String = "") As String
             If path Is Nothing OrElse Not File.Exists(path) Then Return ""
             Dim bytes As Byte() = File.ReadAllBytes(path)
-            Select Case code
-                Case "0" : encodingName = "Default"
-                Case "1" : encodingName = "UTF8"
-                Case Else : encodingName = DetectEncoding(bytes)
-            End Select
+            encodingName = If(code = "1", "UTF8", DetectEncoding(bytes))
             Return Decode(bytes, encodingName)
         End Function
 

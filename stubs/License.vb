@@ -7,7 +7,6 @@ Namespace Global.BaseRegLicense
 
     Public Enum enmRegHive
         CURRENT_USER
-        LOCAL_MACHINE
     End Enum
 
     Public Interface ILicensedObject

@@ -5,7 +5,6 @@ Namespace Global.EvlevikRetail.Common.Logger
 
     Public Class Constants
         Public Enum MessageType
-            Information
             Warning
             [Error]
             Error_
@@ -17,8 +16,6 @@ Namespace Global.EvlevikRetail.Common.Logger
         Public Enum WindowStyle
             Normal
             Hide
-            Minimized
-            Maximized
         End Enum
     End Class
 

@@ -8,7 +8,6 @@ Namespace Global.EvlevikRetail.Common.Text
     Public Class HtmlHelper
         Public Enum HrefType
             href = 0
-            src = 1
             All = 2
             HrefHrefSrcBackGround = 3
         End Enum
@@ -24,7 +23,6 @@ Namespace Global.EvlevikRetail.Common.Text
             If pattern Is Nothing OrElse pattern = "" Then
                 Select Case type
                     Case HrefType.href : pattern = "\shref\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)"
-                    Case HrefType.src : pattern = "\ssrc\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)"
                     Case Else : pattern = "\s(href|src|background)\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)"
                 End Select
             End If
@@ -62,7 +60,6 @@ Namespace Global.EvlevikRetail.Common.RegexExp
 
         Public Enum numberMatch
             FIRST_MATCH = 0
-            LAST_MATCH = 1
         End Enum
 
         Public Property TextToParse As String = ""
@@ -108,10 +105,11 @@ Namespace Global.EvlevikRetail.Common.RegexExp
             Return If(firstGroup, m.Groups(1).Value, m.Value)
         End Function
 
+        ''' <summary>The match with the given number (FIRST_MATCH is the first), or "".</summary>
         Public Function GetOneMatchByNumber(ByVal pattern As String, ByVal number As numberMatch, ByVal options As regexExpOptions) As String
             Dim all As MatchCollection = Matches(pattern, options)
-            If all.Count = 0 Then Return ""
-            Return If(number = numberMatch.LAST_MATCH, all(all.Count - 1).Value, all(0).Value)
+            If all.Count <= number Then Return ""
+            Return all(number).Value
         End Function
 
         Public Function GetMatchObject(ByVal pattern As String, ByVal fromEnd As Boolean, ByVal options As regexExpOptions) As Match

@@ -149,16 +149,21 @@ Public Module Common
     ''' them) into hashNames; the first line of a key counts.
     ''' </summary>
     Public Sub BuildHashNames(ByVal fileName As String)
-        hashNames = New Hashtable(StringComparer.OrdinalIgnoreCase)
-        If Not File.Exists(fileName) Then Exit Sub
+        hashNames = ReadNames(fileName)
+    End Sub
+
+    Private Function ReadNames(ByVal fileName As String) As Hashtable
+        Dim names As New Hashtable(StringComparer.OrdinalIgnoreCase)
+        If Not File.Exists(fileName) Then Return names
         Dim root As String = Path.GetDirectoryName(fileName)
         For Each line As String In FilesAndDir.FileToString(fileName, "", "").Replace(vbCr, "").Split(CChar(vbLf))
             Dim cut As Integer = line.IndexOf(""""c)
             If cut < 0 Then Continue For
             Dim key As String = RelativeKey(line.Substring(0, cut), root)
-            If Not hashNames.ContainsKey(key) Then hashNames.Add(key, line.Substring(cut + 1))
+            If Not names.ContainsKey(key) Then names.Add(key, line.Substring(cut + 1))
         Next
-    End Sub
+        Return names
+    End Function
 
     ''' <summary>
     ''' The name _FolderName.txt gives to a page, folder or bookmark ("" when it names none; "?"
@@ -269,10 +274,7 @@ Public Module Common
     ''' </summary>
     Public Function GetLink(ByVal text As String, ByVal names As Object, ByVal relativePath As String) As String
         Dim table As Hashtable = If(TryCast(names, Hashtable), hashNames)
-        If table Is Nothing AndAlso m_projectPath <> "" Then
-            BuildHashNames(m_projectPath & "\_FolderName.txt")
-            table = hashNames
-        End If
+        If table Is Nothing AndAlso m_projectPath <> "" Then table = ReadNames(m_projectPath & "\_FolderName.txt")
         Dim key As String = Regex.Replace(If(text, ""), "<[^>]*>", "").Trim
         If table Is Nothing OrElse Not table.ContainsKey(key) Then Return text
         Dim fields As String() = table(key).ToString.Split(""""c)

@@ -88,6 +88,20 @@ Public Class ChmTests
     End Sub
 
     <Fact>
+    Public Sub AProjectWithAHiddenChapterCompiles()
+        Dim export As String = SplitTests.WriteExport(folder, SplitTests.Body)
+        Dim names As String = Path.Combine(folder, "names.txt")
+        System.IO.File.WriteAllText(names, "h1_b_SETTINGS""?")
+        Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
+        Dim project As String = SplitTests.Split(folder, settings, export, names)
+        Dim help As HelpWare = Build(project, settings)
+        Assert.DoesNotContain("p1_settings.htm", System.IO.File.ReadAllText(project & "\Guide.hhc"))
+        UseProgram(folder, "hhc.exe", Path.Combine(StubsBin(), "hhc.exe"))
+        help.CompileChm(project & "\Guide.hhp")
+        Assert.True(System.IO.File.Exists(project & "\Guide.chm"))
+    End Sub
+
+    <Fact>
     Public Sub L10_CreateChmCollectionMergesTheChmFilesInSortedOrder()
         Page(folder & "\site\default.htm", "Home")
         Build(Path.Combine(folder, "site"), New OneClickHelp.Configuration.PropertyGrid)

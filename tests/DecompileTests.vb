@@ -68,7 +68,7 @@ Public Class DecompileTests
         Directory.CreateDirectory(site & "\topics")
         System.IO.File.WriteAllText(site & "\default.htm", "<html><head><title>Home</title></head><body>Home</body></html>")
         System.IO.File.WriteAllText(site & "\topics\a.htm", "<html><head><title>Alpha</title></head><body>Alpha</body></html>")
-        System.IO.File.WriteAllText(site & "\topics\b.htm", "<html><head><title>Beta</title></head><body>Beta</body></html>")
+        System.IO.File.WriteAllText(site & "\topics\b.htm", "<html><head><title>Гамма</title></head><body>Beta</body></html>")
         ChmTests.UseProgram(folder, "hxconv.exe", Path.Combine(ChmTests.StubsBin(), "hxconv.exe"))
         ChmTests.UseProgram(folder, "hxcomp.exe", Path.Combine(ChmTests.StubsBin(), "hxcomp.exe"))
         Dim help As HelpWare = ChmTests.Build(site, New OneClickHelp.Configuration.PropertyGrid, 1)
@@ -76,11 +76,14 @@ Public Class DecompileTests
         Assert.Contains("OutputFile=""Guide.HxS""", System.IO.File.ReadAllText(site & "\Guide.HxC"))
         Dim hxf As String = System.IO.File.ReadAllText(site & "\Guide.HxF")
         Assert.Contains("<File Url = ""topics\a.htm""/>", hxf)
+        Assert.Contains("<File Url = ""default.htm""/>", hxf)
         Assert.Contains("<File Url = ""Guide.HxT""/>", hxf)
         Assert.Contains("<HelpIndex Name = ""K""", System.IO.File.ReadAllText(site & "\Guide.HxK"))
         Assert.Contains("Title=""Alpha"" Url=""topics/a.htm""", System.IO.File.ReadAllText(site & "\Guide.HxT"))
+        Assert.Contains("Title=""Гамма"" Url=""topics/b.htm""", System.IO.File.ReadAllText(site & "\Guide.HxT"))
         Using hxs = IO.Compression.ZipFile.OpenRead(site & "\Guide.HxS")
             Assert.Contains("topics/b.htm", hxs.Entries.Select(Function(e) e.FullName))
+            Assert.Contains("default.htm", hxs.Entries.Select(Function(e) e.FullName))
         End Using
 
         System.IO.File.Delete(site & "\topics\b.htm")

@@ -31,6 +31,16 @@ Public Class PageToolTests
     End Sub
 
     <Fact>
+    Public Sub AFooterWithAPageFieldIsKeptAsItIs()
+        Dim file As String = Path.Combine(folder, "footer.htm")
+        Dim field As String = "<p class=MsoFooter>Page <!--[if supportFields]><span style='mso-element:field-begin'></span> PAGE <![endif]-->1<!--[if supportFields]><span style='mso-element:field-end'></span><![endif]--></p>"
+        System.IO.File.WriteAllText(file, HeaderFile.Replace("<p class=MsoHeader>Guide header</p>", "").Replace("id=f1>", "id=f2>" & vbCrLf & field & vbCrLf & "</div>" & vbCrLf & "<div style='mso-element:footer' id=f1>"))
+        Dim footer As String = HelpWare.GetHeaderFooter(file, False)
+        Assert.Contains(field, footer)
+        Assert.Contains("Page footer<img src=""RelativePathToCss/image001.png"">", footer)
+    End Sub
+
+    <Fact>
     Public Sub L12_TheLicenceCheckRefusesAndGivesTheDemoText()
         Dim license As New License()
         Assert.False(license.IsLicenseValid())

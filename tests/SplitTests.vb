@@ -41,10 +41,11 @@ Public Class SplitTests
     ''' Splits the export into the project folder of the settings. The splitter takes the part
     ''' after the last "\" as the folder's name, so it gets parent\name.
     ''' </summary>
-    Friend Shared Function Split(ByVal folder As String, ByVal settings As OneClickHelp.Configuration.PropertyGrid, ByVal export As String) As String
+    Friend Shared Function Split(ByVal folder As String, ByVal settings As OneClickHelp.Configuration.PropertyGrid, ByVal export As String,
+                                 Optional ByVal names As String = "") As String
         Dim project As String = settings.ProjectPath
         Dim splitter As New WordHtmlToHtmls(Path.GetDirectoryName(project) & "\" & Path.GetFileName(project), "", settings)
-        splitter.Split(export, 2, "")
+        splitter.Split(export, 2, names)
         Return project
     End Function
 
@@ -89,6 +90,25 @@ Public Class SplitTests
         Dim project As String = Split(folder, Settings(Path.Combine(folder, "proj"), export), export)
         Assert.Equal(export & StringsEn.Split_1, WordHtmlToHtmls.Bugs)
         Assert.Empty(Directory.GetFiles(project, "*.htm", SearchOption.AllDirectories))
+    End Sub
+
+    <Fact>
+    Public Sub ASlideShowAndALetterSpacingSpanTheNamesFileNamesAreConvertedInAChapter()
+        Dim export As String = WriteExport(folder, Body.Replace("<p class=note>Change them with care.</p>",
+            "<p class=MsoNormal>See the <span style='letter-spacing:.1pt'>Glossary</span>.</p>" & vbCrLf &
+            "<p class=SlideStart>&nbsp;</p>" & vbCrLf & "<table><tr><td><img src=""export_files/image001.gif""></td></tr>" & vbCrLf &
+            "<tr><td><p class=MsoNormal>The first slide</p></td></tr></table>" & vbCrLf & "<p class=SlideEnd>&nbsp;</p>"))
+        Dim names As String = Path.Combine(folder, "names.txt")
+        System.IO.File.WriteAllText(names, "Glossary""Glossary""h1_c_REFERENCE\p1_reference.htm")
+        Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
+        settings.ThumbHeight = "80"
+        Dim project As String = Split(folder, settings, export, names)
+
+        Dim page As String = Text(project, "h1_b_SETTINGS\p1_settings.htm")
+        Assert.Contains("<a href=""h1_c_REFERENCE/p1_reference.htm"">Glossary</a>", page)
+        Assert.Contains("The first slide", page)
+        Assert.Contains("../export_files/image001Small.jpg", page)
+        Assert.True(System.IO.File.Exists(project & "\export_files\image001Small.jpg"))
     End Sub
 
     <Fact>

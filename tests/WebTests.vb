@@ -5,8 +5,10 @@ Imports LanvaVel.HtmlHelp
 Public Class WebTests
     Private ReadOnly folder As String = NewFolder()
 
-    Private Function SplitAs(ByVal type As String, Optional ByVal template As String = "") As OneClickHelp.Configuration.PropertyGrid
-        Dim export As String = SplitTests.WriteExport(folder, SplitTests.Body)
+    Private Const Help3Template As String = "<html><head><title>varTitle</title><meta name=""Microsoft.Help.Id"" content=""varId"" /><meta name=""Microsoft.Help.TocParent"" content=""varTocP"" /><meta name=""Microsoft.Help.TocOrder"" content=""varTocO"" />varCss</head><body>varContent</body></html>"
+
+    Private Function SplitAs(ByVal type As String, Optional ByVal template As String = "", Optional ByVal body As String = SplitTests.Body) As OneClickHelp.Configuration.PropertyGrid
+        Dim export As String = SplitTests.WriteExport(folder, body)
         Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
         settings.TypeCompiledHelp = type
         settings.HtmlTemplate = template
@@ -84,7 +86,7 @@ Public Class WebTests
 
     <Fact>
     Public Sub L7_Help3FillsTheIdsOfEachPageAndLinksThemByID()
-        Dim settings = SplitAs("Help3", "<html><head><title>varTitle</title><meta name=""Microsoft.Help.Id"" content=""varId"" /><meta name=""Microsoft.Help.TocParent"" content=""varTocP"" /><meta name=""Microsoft.Help.TocOrder"" content=""varTocO"" />varCss</head><body>varContent</body></html>")
+        Dim settings = SplitAs("Help3", Help3Template)
         settings.SiteMap = "Guide"
         ChmTests.Build(Path.Combine(folder, "proj"), settings)
 
@@ -94,5 +96,13 @@ Public Class WebTests
         Assert.Contains("content=""Guide-proj--1""".Replace("Guide-proj--1", "-1"), Text("default.htm"))
         Dim logging As String = Text("h1_b_SETTINGS\h2_a_ADVANCED\p1_logging.htm")
         Assert.Contains("<meta name=""Microsoft.Help.Id"" content=""Guide-proj-6"" /><meta name=""Microsoft.Help.TocParent"" content=""Guide-proj-5"" />", logging)
+    End Sub
+
+    <Fact>
+    Public Sub AHelp3PageAfterABooksSubtreeHangsUnderTheBooksParentAsInTheContents()
+        Dim settings = SplitAs("Help3", Help3Template, SplitTests.Body & "<h2>Backup</h2>" & vbCrLf & "<p class=MsoNormal>Keep a copy.</p>" & vbCrLf)
+        settings.SiteMap = "Guide"
+        ChmTests.Build(Path.Combine(folder, "proj"), settings)
+        Assert.Contains("<meta name=""Microsoft.Help.Id"" content=""Guide-proj-7"" /><meta name=""Microsoft.Help.TocParent"" content=""Guide-proj-4"" />", Text("h1_b_SETTINGS\h2_b_BACKUP\p1_backup.htm"))
     End Sub
 End Class

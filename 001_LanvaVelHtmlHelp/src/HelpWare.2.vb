@@ -87,6 +87,8 @@ Partial Public Class HelpWare
             For i = 0 To Common.hhpFilesSection.Count - 1
                 Common.hhpHeader = Common.hhpHeader & Common.hhpFilesSection(i).ToString & vbCrLf
             Next
+            ' The Help 2 file list (ConvertChmProjectToHxs) lists the home page too.
+            If m_homePage <> "" Then Common.hhpFilesSection.Insert(0, m_homePage)
             hashTemp = Nothing
 
             Common.hhpHeader = Common.BuildJumpButtons(Common.hhpHeader, anameBookmark)

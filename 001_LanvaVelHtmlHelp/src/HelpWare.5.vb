@@ -455,9 +455,9 @@ Partial Public Class HelpWare
             'verify if the objet is book
             If CType(arrBooksPages.Item(i), booksPages).type = "b" AndAlso i > 0 Then
 
-                ' A book's parent is the nearest earlier book at a lower level. That parent's
-                ' level goes to olderLevel and this book's own id to oldTocO, so following
-                ' deeper pages attach to this book.
+                ' A book's parent is the nearest earlier book at a lower level. This book's own
+                ' level goes to olderLevel and its id to oldTocO, so following deeper pages
+                ' attach to this book.
                 For k As Integer = (i - 1) To 0 Step -1
 
                     'seach book top
@@ -466,7 +466,7 @@ Partial Public Class HelpWare
 
                             'validate varTocP
                             ht = ht.Replace("varTocP", nameCHM & "-" & k)
-                            olderLevel = CType(arrBooksPages.Item(k), booksPages).level
+                            olderLevel = CType(arrBooksPages.Item(i), booksPages).level
                             oldTocO = nameCHM & "-" & i
                             Exit For
                         End If

@@ -272,9 +272,8 @@ Partial Public Class HelpWare
 
                     Dim matchComments As ArrayList = New ArrayList()
                     matchComments = findreplace.GetMatchArrayList(Common.commentsReg, False, FindReplace.regexExpOptions.Normal, False)
-                    ' Exit For leaves the outer loop, so this block and all later ones are dropped
-                    ' from the result.
-                    If matchComments Is Nothing OrElse matchComments.Count = 0 Then Exit For
+                    ' A block without a VML picture (a field such as PAGE) is kept as it is.
+                    If matchComments Is Nothing Then matchComments = New ArrayList()
 
                     For j = 0 To matchComments.Count - 1
                         findreplace.TextToParse = CStr(matchComments(j))

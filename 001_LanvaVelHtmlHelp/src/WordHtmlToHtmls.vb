@@ -153,6 +153,8 @@ Public Class WordHtmlToHtmls
             EvlevikRetail.Common.IO.FilesAndDir.WriteFile(m_projectPath & "\_FolderName.txt", "_css""?" & vbCrLf, Encoding.UTF8, False, "")
             EvlevikRetail.Common.IO.FilesAndDir.AppendToFile(m_projectPath & "\_FolderName.txt", EvlevikRetail.Common.IO.FilesAndDir.FileToString(folderName, Encoding.UTF8) & vbCrLf)
         End If
+        ' Common.GetLink looks letter-spacing spans up in this project's names until Split ends.
+        Common.BuildHashNames(m_projectPath & "\_FolderName.txt")
         ' Resets the h1 counter and, through the chain, h2 to h4, so folder letters start again
         ' from a.
         GetDescindingName(True)
@@ -394,6 +396,7 @@ Public Class WordHtmlToHtmls
             ' Common.Project is shared state set by the constructor. A second Split on the same
             ' instance fails once it reads it.
             If Not (Common.Project Is Nothing) Then Common.Project = Nothing
+            Common.hashNames = Nothing
         End Try
     End Sub
     ''' <summary>
@@ -1118,7 +1121,7 @@ Public Class WordHtmlToHtmls
                         ' turned into \.
                         Dim scaconePict As String = CInt(p * Images.CalculateAspectRatioAndSetDimensions(Images.LoadImageFile(Common.Project.ProjectPath & "\" & img.Replace("../", "").Replace("/", "\")))).ToString
 
-                        Images.ImageSaveAs(Images.LoadImageFile(Common.Project.ProjectPath & "\" & img.Replace("../", "").Replace("/", "\")), Common.Project.ProjectPath & "\" & IO.Path.GetDirectoryName(img).Replace("..\", "").Replace("/", "\") & "\" & smallPictureName & "Small.jpg", "Jpeg", "75", True, scaconePict, p.ToString)
+                        Images.ImageSaveAs(Images.LoadImageFile(Common.Project.ProjectPath & "\" & img.Replace("../", "").Replace("/", "\")), Common.Project.ProjectPath & "\" & IO.Path.GetDirectoryName(img).Replace("/", "\").Replace("..\", "") & "\" & smallPictureName & "Small.jpg", "Jpeg", "75", True, scaconePict, p.ToString)
                         Y += 1
 
                         FindReplace.TextToParse = arrTR(Y)

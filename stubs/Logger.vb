@@ -39,8 +39,9 @@ Namespace Global.EvlevikRetail.Common.Logger
         Public Shared ProjectFile As String = ""
 
         ''' <summary>
-        ''' Writes the message to the error stream and, when writeLog is set, to the log file beside
-        ''' the settings file; a message box only when showDialog is set.
+        ''' Writes the message to the error stream and, when writeLog is set, to the log file in the
+        ''' temp folder; shows it in a message box when showDialog is set or the program runs its
+        ''' message loop (Application.Run: a window is open), so that console runs and tests only log.
         ''' </summary>
         Public Shared Sub ShowError(ByVal message As String, Optional ByVal type As Constants.MessageType = Constants.MessageType.Error,
                                     Optional ByVal writeLog As Boolean = True, Optional ByVal showDialog As Boolean = False,
@@ -53,8 +54,16 @@ Namespace Global.EvlevikRetail.Common.Logger
                 Catch
                 End Try
             End If
-            If showDialog Then MessageBox.Show(message, type.ToString)
+            If showDialog OrElse InMessageLoop() Then MessageBox.Show(message, type.ToString)
         End Sub
+
+        ''' <summary>
+        ''' True inside Application.Run. Mono's Application.MessageLoop turns False once a modal
+        ''' dialog closes, so the call stack tells.
+        ''' </summary>
+        Private Shared Function InMessageLoop() As Boolean
+            Return New StackTrace().GetFrames().Any(Function(frame) frame.GetMethod()?.DeclaringType Is GetType(Application) AndAlso frame.GetMethod().Name = "Run")
+        End Function
 
         Private Shared Function SettingsFile() As String
             If ProjectFile IsNot Nothing AndAlso ProjectFile <> "" Then Return ProjectFile

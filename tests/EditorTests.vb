@@ -24,7 +24,7 @@ Public Class EditorTests
     <Fact>
     Public Sub E1_OpeningAnOldProjectUpgradesItAndShowsItsValues()
         Dim file As String = ProjectFile()
-        Dim old As String = System.IO.File.ReadAllText(file).Replace("<add key=""HtmlTemplate""", "<add key=""Body""")
+        Dim old As String = System.IO.File.ReadAllText(file).Replace("<add key=""HtmlTemplate"" value=""""", "<add key=""Body"" value=""&lt;p&gt;varContent""")
         old = old.Replace("    <add key=""SpanTag"" value=""True"" />" & vbLf, "")
         old = old.Substring(0, old.IndexOf("  <Chm2Word>")) & old.Substring(old.IndexOf("  <ProjectSettings>"))
         System.IO.File.WriteAllText(file, old)
@@ -34,15 +34,35 @@ Public Class EditorTests
             Assert.Equal("Guide", form.Project.ChmCaption)
             Assert.Equal("1033 English (USA)", form.Project.LangId)
             Assert.Equal(20, form.Project.LengthFileName)
+            Assert.Equal("<p>varContent", form.Project.HtmlTemplate)
             Assert.False(form.Project.IsDirty)
             Assert.Equal(file, form.Controls("txtConfigFile").Text)
         End Using
         Dim upgraded As String = System.IO.File.ReadAllText(file)
         Assert.DoesNotContain("key=""Body""", upgraded)
-        Assert.Equal("", Value(file, "WordHtmlToHtmls", "HtmlTemplate"))
+        Assert.Equal("<p>varContent", Value(file, "WordHtmlToHtmls", "HtmlTemplate"))
         Assert.Equal("False", Value(file, "Chm2Word", "IsOpenWordFile"))
         Assert.Equal("False", Value(file, "WordHtmlToHtmls", "SpanTag"))
         Assert.Equal("False", Value(file, "Help3", "Branding"))
+    End Sub
+
+    <Fact>
+    Public Sub AProjectFileTheStartCannotOpenIsReportedAndTheEmptyEditorOpens()
+        Dim main = GetType(frmPropertyGrid).Assembly.GetType("OneClickHelp.Configuration.Program").GetMethod("Main", Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public)
+        Dim shown = AnswerNextDialog(DialogResult.OK)
+        Dim opened As String = "none"
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   Dim editor = Application.OpenForms.OfType(Of frmPropertyGrid).FirstOrDefault()
+                                   If editor Is Nothing Then Exit Sub
+                                   timer.Stop()
+                                   opened = editor.ConfigurationFile
+                                   editor.Close()
+                               End Sub
+        timer.Start()
+        main.Invoke(Nothing, {New String() {Path.Combine(folder, "missing.1ch")}})
+        Assert.Equal("Project Editor|OK", shown.Single())
+        Assert.Null(opened)
     End Sub
 
     <Fact>

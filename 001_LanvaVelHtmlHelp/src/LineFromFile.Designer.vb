@@ -53,7 +53,7 @@ Partial Class LineFromFile
         Me.btnNextLine.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnNextLine.Location = New System.Drawing.Point(529, 21)
         Me.btnNextLine.Name = "btnNextLine"
-        Me.btnNextLine.Size = New System.Drawing.Size(107, 23)
+        Me.btnNextLine.Size = New System.Drawing.Size(107, 26)
         Me.btnNextLine.TabIndex = 1
         Me.btnNextLine.Text = "След.Строка"
         Me.btnNextLine.UseVisualStyleBackColor = True
@@ -72,7 +72,7 @@ Partial Class LineFromFile
         Me.btnNextFile.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnNextFile.Location = New System.Drawing.Point(816, 22)
         Me.btnNextFile.Name = "btnNextFile"
-        Me.btnNextFile.Size = New System.Drawing.Size(75, 23)
+        Me.btnNextFile.Size = New System.Drawing.Size(75, 26)
         Me.btnNextFile.TabIndex = 3
         Me.btnNextFile.Text = "NextFile"
         Me.btnNextFile.UseVisualStyleBackColor = True
@@ -99,7 +99,7 @@ Partial Class LineFromFile
         Me.btnShowChar.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnShowChar.Location = New System.Drawing.Point(529, 307)
         Me.btnShowChar.Name = "btnShowChar"
-        Me.btnShowChar.Size = New System.Drawing.Size(152, 23)
+        Me.btnShowChar.Size = New System.Drawing.Size(152, 26)
         Me.btnShowChar.TabIndex = 6
         Me.btnShowChar.Text = "Показать символ ->"
         Me.btnShowChar.UseVisualStyleBackColor = True

@@ -163,11 +163,12 @@ Public Class frmPropertyGrid
                                 Case "ProgramAfterBackHomeNext" : Me.Project.ProgramAfterBackHome = attrValue.Value.ToString
                                 Case "ProgramAfterBuildChmFiles" : Me.Project.ProgramAfterBuildChmFiles = attrValue.Value.ToString
                                 Case "ProgramAfterChmCompilation" : Me.Project.ProgramAfterChmCompilation = attrValue.Value.ToString
-                                ' Both HtmlTemplatePath and HtmlTemplate fill
+                                ' HtmlTemplatePath, HtmlTemplate and the old files' Body all fill
                                 ' Project.HtmlTemplate, so the one that comes later in the
                                 ' document wins. If HtmlTemplatePath="a" comes before
                                 ' HtmlTemplate="b", the result is "b".
                                 Case "HtmlTemplatePath" : Me.Project.HtmlTemplate = attrValue.Value.ToString
+                                Case "Body" : Me.Project.HtmlTemplate = attrValue.Value.ToString
                                 Case "HeaderNavigation" : Me.Project.HeaderNavigation = attrValue.Value.ToString
                                 Case "FooterNavigation" : Me.Project.FooterNavigation = attrValue.Value.ToString
                                 ' CInt and CBool throw on text they cannot convert, such as an

@@ -112,7 +112,8 @@ Public Class ChmTests
         System.IO.File.Copy(folder & "\site\Guide.chm", folder & "\books\beta.chm")
 
         Dim settings As New OneClickHelp.Configuration.PropertyGrid With {.ChmCollectionSortList = "beta, alpha"}
-        Dim hhp As String = New Collection(folder & "\books", "Books", "0x409 English (United States)", settings).CreateChmCollection(folder & "\books")
+        Dim books As New Collection(folder & "\books", "Books", "0x409 English (United States)", settings)
+        Dim hhp As String = books.CreateChmCollection(folder & "\books")
 
         Assert.Contains("[MERGE FILES]" & Environment.NewLine & "alpha.chm" & Environment.NewLine & "beta.chm", hhp)
         Assert.Contains("Default topic=CollectionMaster.htm", hhp)
@@ -121,6 +122,16 @@ Public Class ChmTests
         Assert.Contains("value=""CollectionMaster.htm""", System.IO.File.ReadAllText(folder & "\books\CollectionMaster.hhk"))
         Assert.Contains("alpha" & vbCrLf & "<br>", System.IO.File.ReadAllText(folder & "\books\CollectionMaster.htm"))
         Assert.True(System.IO.File.Exists(folder & "\books\CollectionMaster.chm"))
+
+        ' The same instance builds another folder from its own files.
+        Directory.CreateDirectory(folder & "\more")
+        System.IO.File.Copy(folder & "\site\Guide.chm", folder & "\more\gamma.chm")
+        Page(folder & "\more\start.htm", "Start")
+        Common.Project = settings
+        hhp = books.CreateChmCollection(folder & "\more")
+        Assert.Contains("[MERGE FILES]" & Environment.NewLine & "gamma.chm" & Environment.NewLine, hhp)
+        Assert.DoesNotContain("alpha.chm", hhp)
+        Assert.Contains("Default topic=start.htm", hhp)
     End Sub
 
     <Fact>
@@ -136,24 +147,28 @@ Public Class ChmTests
 
     <Fact>
     Public Sub FolderNamesHideOrLeaveOutPagesAndStartPagesChooseABooksLink()
-        Page(folder & "\site\default.htm", "Home")
+        Page(folder & "\site\default.htm", "Home", "<script src=""_css/shared.js""></script>")
         Page(folder & "\site\hidden.htm", "Hidden")
         Page(folder & "\site\extra.htm", "Extra")
         Page(folder & "\site\single\only.htm", "Only")
-        Page(folder & "\site\book\one.htm", "One")
+        Page(folder & "\site\book\one.htm", "One", "<A NAME=""TTsetup""></A>")
         Page(folder & "\site\book\start.htm", "Start")
-        System.IO.File.WriteAllText(folder & "\site\_FolderName.txt", "hidden.htm""?" & vbCrLf & "extra.htm""-" & vbCrLf & "book""Chapter" & vbCrLf)
+        Page(folder & "\site\deep\sub\inner.htm", "Inner")
+        System.IO.File.WriteAllText(folder & "\site\_FolderName.txt", "hidden.htm""?" & vbCrLf & "extra.htm""-" & vbCrLf & "book""Chapter" & vbCrLf & "TTsetup""Setting up" & vbCrLf)
         Build(Path.Combine(folder, "site"), New OneClickHelp.Configuration.PropertyGrid, 0, "start.htm")
 
         Dim contents As String = Entries(folder & "\site\Guide.hhc")
         Assert.Contains("Chapter=book\start.htm;<UL>;One=book\one.htm;</UL>;", contents)
         Assert.Contains("single=single\only.htm;", contents)
+        Assert.Contains("deep=deep\sub\inner.htm;", contents)
         Assert.DoesNotContain("single=single\only.htm;<UL>", contents)
         Assert.DoesNotContain("hidden.htm", contents)
         Assert.DoesNotContain("extra.htm", contents)
         Dim files As String = System.IO.File.ReadAllText(folder & "\site\Guide.hhp")
         Assert.Contains("extra.htm", files)
         Assert.DoesNotContain("hidden.htm", files)
+        Assert.Matches("(?m)^minusHot\.gif\r?$", files)
+        Assert.Matches("value=""Setting up"">\s*<param name=""Local"" value=""book\\one\.htm#TTsetup""", System.IO.File.ReadAllText(folder & "\site\Guide.hhk"))
     End Sub
 
     <Fact>

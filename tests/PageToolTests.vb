@@ -76,13 +76,13 @@ Public Class PageToolTests
             CallPrivate(viewer, "btnNextFile_Click", viewer, EventArgs.Empty)
             Assert.Equal("p0.htm", text("lblFile"))
             viewer.Controls("txtLineNumber").Text = "1"
-            CallPrivate(viewer, "txtLineNumber_Enter", viewer, EventArgs.Empty)
+            CallPrivate(viewer.Controls("txtLineNumber"), "OnKeyDown", New KeyEventArgs(Keys.Enter))
             Assert.Equal("<html>", text("txtLine"))
         End Using
     End Sub
 
     <Fact>
-    Public Sub ALinePastTheEndIsReportedNotThrownByNextLine()
+    Public Sub ALinePastTheEndIsReportedNotThrownByNextLineOrNextFile()
         Using viewer As LineFromFile = NewViewer("one line")
             viewer.Show()
             Dim reported As New StringWriter
@@ -90,6 +90,9 @@ Public Class PageToolTests
             Console.SetError(reported)
             Try
                 CallPrivate(viewer, "btnNextLine_Click", viewer, EventArgs.Empty)
+                Assert.Contains("IndexOutOfRangeException", reported.ToString)
+                reported.GetStringBuilder().Clear()
+                CallPrivate(viewer, "btnNextFile_Click", viewer, EventArgs.Empty)
             Finally
                 Console.SetError(oldError)
             End Try

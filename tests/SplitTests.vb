@@ -114,12 +114,28 @@ Public Class SplitTests
     <Fact>
     Public Sub LengthNodeNameAndLengthFileNameCutNames()
         Dim export As String = WriteExport(folder, Body)
+        System.IO.File.WriteAllText(export, System.IO.File.ReadAllText(export).Replace("<title>Guide</title>", "<title>A guide to the program</title>"))
         Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
         settings.LengthNodeName = 4
-        settings.LengthFileName = 5
+        settings.LengthFileName = 8
         Dim project As String = Split(folder, settings, export)
-        Assert.True(System.IO.File.Exists(project & "\h1_a_INST\p1_insta.htm"))
+        Assert.True(System.IO.File.Exists(project & "\h1_a_INST\p1_installa.htm"))
         Assert.True(Directory.Exists(project & "\h1_b_SETT\h2_a_ADVA"))
+        Assert.True(System.IO.File.Exists(project & "\default.htm"))
+        settings.LengthFileName = 0
+        Split(folder, settings, export)
+        Assert.True(System.IO.File.Exists(project & "\h1_a_INST\p1_installation.htm"))
+    End Sub
+
+    <Fact>
+    Public Sub PagesOfOneNameInTwoFoldersGetAnAliasAndAMapLineEach()
+        Dim export As String = WriteExport(folder, "<h1>One</h1>" & vbCrLf & "<h2>Notes</h2>" & vbCrLf & "<p class=MsoNormal>First.</p>" & vbCrLf &
+                                                   "<h1>Two</h1>" & vbCrLf & "<h2>Notes</h2>" & vbCrLf & "<p class=MsoNormal>Second.</p>" & vbCrLf)
+        Dim project As String = Split(folder, Settings(Path.Combine(folder, "proj"), export), export)
+        Dim aliases As String = Text(project, "_aliasSection.txt")
+        Assert.Matches("\d+=h1_a_ONE\\h2_a_NOTES\\p1_notes\.htm", aliases)
+        Assert.Matches("\d+=h1_b_TWO\\h2_a_NOTES\\p1_notes\.htm", aliases)
+        Assert.Equal(System.Text.RegularExpressions.Regex.Matches(aliases, "(?m)^\d+=").Count, System.Text.RegularExpressions.Regex.Matches(Text(project, "_mapSection.txt"), "#define").Count)
     End Sub
 
     <Fact>

@@ -150,6 +150,10 @@ Public Class Collection
             Throw New Exception(projectPath & ErrorsEn.DirectoryNotExists)
         End If
 
+        ' The templates are filled in local copies, so the fields keep their placeholders for the
+        ' next call on this instance.
+        Dim hhp As String = Me.hhp, hhc As String = Me.hhc, hhk As String = Me.hhk, MasterHtml As String = Me.MasterHtml
+
         Try
             RaiseEvent RecursionProcessed1("Running CreateChmCollection...", 0, 0, Common.EventType.ThreadStart)
 
@@ -213,7 +217,7 @@ Public Class Collection
 
             ' --- Create project html ---
             Dim items2 = New ArrayList
-            GetFilesListByFilter(m_projectPath, items2, IsRecursion.No, ".htm*", "", "", True)
+            GetFilesListByFilter(projectPath, items2, IsRecursion.No, ".htm*", "", "", True)
 
             defaultTopic = ""
             ' The first .htm* file in the folder becomes the start page. On a later run, a

@@ -203,15 +203,16 @@ Partial Public Class HelpWare
 
                 ' Pages that load the shared script also need its four tree icons, taken from
                 ' the page's folder and given relative to the project with forward slashes.
-                htmlFile = Path.GetDirectoryName(htmlFile)
+                htmlFile = Path.GetDirectoryName(htmlFile) & "\"
 
-                htmlFile = htmlFile.Replace(projectPath & "\", "").Replace("\", "/")
+                ' The folder below the project root with a closing "/", or "" for the root itself.
+                htmlFile = Mid(htmlFile, Len(projectPath) + 2).Replace("\", "/")
                 ' These go into the same shared list as the references above, which grows over
                 ' calls. Nothing here filters duplicates.
-                Common.hhpFilesSection.Add(htmlFile & "/minusHot.gif")
-                Common.hhpFilesSection.Add(htmlFile & "/minusCold.gif")
-                Common.hhpFilesSection.Add(htmlFile & "/plusHot.gif")
-                Common.hhpFilesSection.Add(htmlFile & "/plusCold.gif")
+                Common.hhpFilesSection.Add(htmlFile & "minusHot.gif")
+                Common.hhpFilesSection.Add(htmlFile & "minusCold.gif")
+                Common.hhpFilesSection.Add(htmlFile & "plusHot.gif")
+                Common.hhpFilesSection.Add(htmlFile & "plusCold.gif")
             End If
 
             '  Add the files to the System Files Tables)
@@ -557,7 +558,7 @@ Partial Public Class HelpWare
             If allFilesInFolder Is Nothing OrElse allFilesInFolder.Count = 0 Then Return Nothing
 
             If allFilesInFolder.Count = 1 Then
-                Return chapterFolder & Path.GetFileName(allFilesInFolder.Item(0).ToString)
+                Return chapterFolder & Mid(allFilesInFolder.Item(0).ToString, Len(pathName) + 2)
             End If
 
             ' Start pages are a comma-separated list tried in order, and the first one found
@@ -662,7 +663,7 @@ Partial Public Class HelpWare
             For i = 0 To aNames.Count - 1
                 ' Reduces an a-name tag to the bare bookmark name, also when the tag breaks
                 ' onto a new line after "<a".
-                aNames(i) = aNames(i).ToString.Replace("<a name=", "").Replace("<a" & vbCrLf & "name=", "")
+                aNames(i) = Regex.Replace(aNames(i).ToString, "<a(\s|\r\n)name=", "", RegexOptions.IgnoreCase)
                 aNames(i) = aNames(i).ToString.Replace(">", "").Trim(""""c)
 
                 Dim bookMark As String = aNames(i).ToString

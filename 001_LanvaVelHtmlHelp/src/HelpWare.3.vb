@@ -82,8 +82,7 @@ Partial Public Class HelpWare
 
         Dim logGlobalName = Logger.Wrapper.ProjectFile
         ' SaveValueToAppConfig and GetValueFromAppConfig act on Logger.Wrapper.ProjectFile, so
-        ' it is pointed at the configuration file here. The Finally block restores it only
-        ' when the saved name was not empty.
+        ' it is pointed at the configuration file here. The Finally block restores it.
         Logger.Wrapper.ProjectFile = Common.ConfigFile
 
         Try
@@ -147,9 +146,7 @@ Partial Public Class HelpWare
         Finally
             help = Nothing
 
-            If logGlobalName <> "" Then
-                Logger.Wrapper.ProjectFile = logGlobalName
-            End If
+            Logger.Wrapper.ProjectFile = logGlobalName
 
         End Try
 
@@ -190,23 +187,23 @@ Partial Public Class HelpWare
 
         Try
 
-            Dim myProcess As Process = Process.Start(New ProcessStartInfo(nameApp) With {.Arguments = """" & hhpFile & """", .RedirectStandardError = True, .RedirectStandardOutput = True, .UseShellExecute = False, .CreateNoWindow = True})
-            ' Output is read to the end before WaitForExit, so the compiler is not left
-            ' blocked writing to a full pipe.
-            Dim stdOut As String = myProcess.StandardOutput.ReadToEnd()
-            Dim errMessage As String = myProcess.StandardError.ReadToEnd()
-            myProcess.WaitForExit()
-            ' Any text on standard error counts as failure.
-            If errMessage <> "" Then
-                Logger.Wrapper.ShowError(errMessage, Constants.MessageType.UserError, False, False, True)
-                Throw New Exception(errMessage)
-            End If
-            ' "Compilation failed" in standard output is only shown to the user. It does not
-            ' throw.
-            If stdOut.IndexOf("Compilation failed") > -1 Then
-                Logger.Wrapper.ShowError("Errors found " & vbNewLine & stdOut, Constants.MessageType.UserError, False, False, True)
-            End If
-            myProcess.Dispose()
+            Using myProcess As Process = Process.Start(New ProcessStartInfo(nameApp) With {.Arguments = """" & hhpFile & """", .RedirectStandardError = True, .RedirectStandardOutput = True, .UseShellExecute = False, .CreateNoWindow = True})
+                ' Output is read to the end before WaitForExit, so the compiler is not left
+                ' blocked writing to a full pipe.
+                Dim stdOut As String = myProcess.StandardOutput.ReadToEnd()
+                Dim errMessage As String = myProcess.StandardError.ReadToEnd()
+                myProcess.WaitForExit()
+                ' Any text on standard error counts as failure.
+                If errMessage <> "" Then
+                    Logger.Wrapper.ShowError(errMessage, Constants.MessageType.UserError, False, False, True)
+                    Throw New Exception(errMessage)
+                End If
+                ' "Compilation failed" in standard output is only shown to the user. It does not
+                ' throw.
+                If stdOut.IndexOf("Compilation failed") > -1 Then
+                    Logger.Wrapper.ShowError("Errors found " & vbNewLine & stdOut, Constants.MessageType.UserError, False, False, True)
+                End If
+            End Using
 
         Catch ex As Exception
             Throw New Exception("Error in ChmWare.CompileChm" & vbNewLine & _
@@ -226,9 +223,8 @@ Partial Public Class HelpWare
             Return False
         End If
 
-        ' This is set to empty before the Try. If the method fails before the project file is
-        ' captured, the Finally block then leaves the logger untouched.
-        Dim logGlobalName = ""
+        ' Captured before the Try, so the Finally block always puts the logger's project file back.
+        Dim logGlobalName = Logger.Wrapper.ProjectFile
 
         Dim nameApp As String
         Try
@@ -267,9 +263,7 @@ Partial Public Class HelpWare
 
         Finally
 
-            If logGlobalName <> "" Then
-                Logger.Wrapper.ProjectFile = logGlobalName
-            End If
+            Logger.Wrapper.ProjectFile = logGlobalName
 
         End Try
 
@@ -299,9 +293,9 @@ Partial Public Class HelpWare
             If File.Exists(chmProject & "\" & projectName & ".HxC") Then
                 Kill(chmProject & "\" & projectName & ".HxC")
             End If
-            ' These replacements overwrite the hxcHeader field itself. After the first call
-            ' the placeholders are gone, and later calls on the same instance write the first
-            ' project's values again.
+            ' Local copies of the templates, so the fields keep their placeholders for the next
+            ' call on this instance.
+            Dim hxcHeader As String = Me.hxcHeader, hxfHeader As String = Me.hxfHeader
             hxcHeader = hxcHeader.Replace("|Title|", projectName)
 
             hxcHeader = hxcHeader.Replace("|hxs|", projectName & ".HxS")
@@ -319,8 +313,7 @@ Partial Public Class HelpWare
             End If
 
             For i = 0 To Common.hhpFilesSection.Count - 1
-                ' Ampersands are escaped because each name becomes an XML attribute value. The
-                ' &= appends to the field, so entries from earlier calls remain.
+                ' Ampersands are escaped because each name becomes an XML attribute value.
                 hxfHeader &= "<File Url = """ & Common.hhpFilesSection(i).ToString.Replace("&", "&amp;") & """/>" & vbNewLine
             Next
 

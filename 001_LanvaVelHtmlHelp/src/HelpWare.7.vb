@@ -122,7 +122,7 @@ Partial Public Class HelpWare
                     dataToConvert.TextToParse = Text2Convert
                     If RegexServers IsNot Nothing Then
                         For k As Integer = 0 To RegexServers.Length - 1
-                            If RegexServers(k).IndexOf("\" & "#") > 0 Then
+                            If RegexServers(k).IndexOf("\" & "#") >= 0 Then
                                 RegexServers(k) = RegexServers(k).Replace("\" & "#", "<<<<<<%%%>>>>>>")
                             End If
                             Dim arr = RegexServers(k).Split("#"c)
@@ -182,10 +182,10 @@ Partial Public Class HelpWare
                         If links(j).IndexOf("#") = 0 Then
                             'local link
                             dataToConvert.TextToParse = Text2Convert
-                            Text2Convert = dataToConvert.Replace2("href(\s?|\s+)=(\s?|\s+)""" & links(j).Replace("#", "\#").Replace("(", "\(").Replace(")", "\)") & """", "href=""" & links(j) & name & """")
+                            Text2Convert = dataToConvert.Replace2("href(\s?|\s+)=(\s?|\s+)""" & Regex.Escape(links(j)) & """", "href=""" & links(j) & name & """")
                             dataToConvert.TextToParse = Text2Convert
                             Dim id = links(j).Replace("#", "")
-                            Text2Convert = dataToConvert.Replace2("name(\s?|\s+)=(\s?|\s+)""" & id & """", "name=""" & id & name & """")
+                            Text2Convert = dataToConvert.Replace2("name(\s?|\s+)=(\s?|\s+)""" & Regex.Escape(id) & """", "name=""" & id & name & """")
 
                             dataToConvert.TextToParse = Text2Convert
                             For k As Integer = j + 1 To links.Length - 1
@@ -263,8 +263,9 @@ Partial Public Class HelpWare
 
                     Dim firstFileDir As String = Path.GetDirectoryName(CStr(topicsPhysicalFiles(0)))
                     Dim countSl = EvlevikRetail.Common.Helper.Strings.CountSubstringInString(FilesAndDir.GetRelativePathFromCurrentFile(CStr(topicsPhysicalFiles(i)), CStr(topicsPhysicalFiles(i)), firstFileDir), "../")
+                    ' Each pass takes one "../" off the front of every relative link.
                     For k As Integer = 1 To countSl
-                        Text2Convert = Text2Convert.Replace("../", "")
+                        Text2Convert = Regex.Replace(Text2Convert, "\.\./((?:\.\./)*)", "$1")
                     Next
 
                     Dim sx = ""

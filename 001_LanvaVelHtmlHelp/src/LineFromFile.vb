@@ -53,9 +53,13 @@ Public Class LineFromFile
             i = 0
         End If
         arr = EvlevikRetail.Common.IO.FilesAndDir.FileToArray(m_projectPath & "\" & arrBooksPages(i).url, vbCrLf, EvlevikRetail.Common.IO.FilesAndDir.Codes.UTF8)
-        ' The line number is 1-based and stays the same across files, so a shorter file throws
-        ' here.
-        txtLine.Text = arr(CInt(txtLineNumber.Text) - 1)
+        ' The line number is 1-based and stays the same across files, so a shorter file is
+        ' reported here and the line box keeps its text.
+        Try
+            txtLine.Text = arr(CInt(txtLineNumber.Text) - 1)
+        Catch ex As Exception
+            Logger.Wrapper.ShowError(ex.ToString, Constants.MessageType.Error, True, False, True)
+        End Try
         lblFile.Text = System.IO.Path.GetFileName(arrBooksPages(i).url)
         btnShowChar_Click("", Nothing)
     End Sub
@@ -82,7 +86,9 @@ Public Class LineFromFile
         End Try
     End Sub
 
-    Private Sub txtLineNumber_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtLineNumber.Enter
+    Private Sub txtLineNumber_Enter(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtLineNumber.KeyDown
+        ' Shows the line when the Enter key is pressed in the box, as its tooltip says.
+        If e.KeyCode <> Keys.Enter Then Exit Sub
         Try
             txtLine.Text = arr(CInt(txtLineNumber.Text) - 1)
             btnShowChar_Click("", Nothing)

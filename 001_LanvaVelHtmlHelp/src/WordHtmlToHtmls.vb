@@ -22,7 +22,7 @@ Public Class WordHtmlToHtmls
     Private m_regexPath As String
     Private m_projectPath As String
 
-    Private regexExternalRef As String = "[^\#|h|f||[].*?"""
+    Private regexExternalRef As String = "(?!https?:|ftp:|file:)[^\#|[].*?"""
     ''' <summary>
     ''' WriteHtmlPage fills varTitle, varCharset, varCss and varContent for each page. The content
     ''' attribute opens with ' and is closed by the charset text, e.g. charset=windows-1252'.
@@ -213,7 +213,7 @@ Public Class WordHtmlToHtmls
                 Replace("/p>  <", "/p><").
                 Replace("<b> </b>", " ").
                 Replace("<b></b>", "").
-                Replace("<i</i>", "").
+                Replace("<i></i>", "").
                 Replace("<br clear=all style='page-break-before:always'>", "").
                 Replace("&lt;", "&#60;").
                 Replace("&gt;", "&#62;").
@@ -224,7 +224,7 @@ Public Class WordHtmlToHtmls
                 Replace("&copy;", "&#169;").
                 Replace("&middot;", "&#183;").
                 Replace("&iquest;", "&#191;").
-                Replace("&eacute;", "&#201;").
+                Replace("&eacute;", "&#233;").
                 Replace("&oacute;", "&#243;").
                 Replace("&trade;", "&#8482;").
                 Replace("<br>", "<br />").
@@ -291,7 +291,7 @@ Public Class WordHtmlToHtmls
                             language = "en-us"
                         Case "1036 French (France)"
                             language = "fr-fr"
-                        Case "1043 German(Germany)"
+                        Case "1031 German (Germany)"
                             language = "de-de"
                     End Select
                 End If
@@ -335,7 +335,7 @@ Public Class WordHtmlToHtmls
                     sInitAppConfigFile = Wrapper.appConfigFile
                     Wrapper.appConfigFile = Wrapper.ProjectFile
 
-                    Wrapper.SaveValueToAppConfig("isDefaultOrUtf8", "True", "WordHtmlToHtmls", "", "")
+                    Wrapper.SaveValueToAppConfig("isDefaultOrUtf8", "False", "WordHtmlToHtmls", "", "")
 
                     Wrapper.appConfigFile = sInitAppConfigFile
 
@@ -702,11 +702,11 @@ Public Class WordHtmlToHtmls
             FindReplace = New EvlevikRetail.Common.RegexExp.FindReplace(html)
             If title = "" Then strTitle = Common.GetTitle(html, closeTag) Else strTitle = title
             If filename = "" Then filename = strTitle
-            If fileName.Length > 0 Then
+            If Common.Project.LengthFileName > 0 Then
                 If filename.Length > Common.Project.LengthFileName Then filename = filename.Substring(0, Common.Project.LengthFileName)
             End If
             If Common.Project.LengthFileName > 0 Then
-                If strTitle.Length > Common.Project.LengthFileName Then
+                If filename.Length > Common.Project.LengthFileName Then
                     filename = filename.Substring(0, Common.Project.LengthFileName)
                 End If
             End If
@@ -852,16 +852,16 @@ Public Class WordHtmlToHtmls
                 EvlevikRetail.Common.IO.FilesAndDir.WriteEncodedFile((pathName & "\" & htmlFileName), html, System.Text.Encoding.UTF8, False, "")
             End If
             'END PARSE-------------------------------------------------------
+            Dim pageId As String = (pathName & "\" & htmlFileName).Replace(m_projectPath & "\", "").GetHashCode.ToString.Replace("-", "")
             Try
-                ' The ID is the file name's String.GetHashCode without the sign, so -1234567 and
-                ' 1234567 give the same ID. nameHash rejects a repeated ID, whether from the same
-                ' file name in another folder or from such a clash. That page then gets the
-                ' exception message as its alias key and no map line. String.GetHashCode is not
-                ' guaranteed to match between framework versions or between 32- and 64-bit
-                ' processes.
-                nameHash.Add(htmlFileName.GetHashCode.ToString.Replace("-", ""), "")
-                aliasSection += htmlFileName.GetHashCode.ToString.Replace("-", "") + "=" + (pathName & "\" & htmlFileName).Replace(m_projectPath & "\", "") & vbCrLf
-                mapSection += "#define " + htmlFileName.GetHashCode.ToString.Replace("-", "") + " " + htmlFileName.GetHashCode.ToString.Replace("-", "") + vbCrLf
+                ' The ID is the String.GetHashCode of the page's path below the project folder,
+                ' without the sign, so -1234567 and 1234567 give the same ID. nameHash rejects a
+                ' repeated ID from such a clash. That page then gets the exception message as its
+                ' alias key and no map line. String.GetHashCode is not guaranteed to match between
+                ' framework versions or between 32- and 64-bit processes.
+                nameHash.Add(pageId, "")
+                aliasSection += pageId + "=" + (pathName & "\" & htmlFileName).Replace(m_projectPath & "\", "") & vbCrLf
+                mapSection += "#define " + pageId + " " + pageId + vbCrLf
             Catch ex As Exception
                 aliasSection += ex.Message + "=" + (pathName & "\" & htmlFileName).Replace(m_projectPath & "\", "") & vbCrLf
             End Try
@@ -1167,7 +1167,7 @@ Public Class WordHtmlToHtmls
             Dim slideareaWidth, wrapperWidth As String
             slideareaWidth = (imgWidth - 45).ToString
             wrapperWidth = (imgWidth + 5).ToString
-            If Not (IO.File.Exists(cssPath & "slideshow.css")) Then
+            If Not (IO.File.Exists(pathName & "\slideshow.css")) Then
                 Dim cssText As String = EvlevikRetail.Common.IO.FilesAndDir.GetEmbeddedResource(Reflection.Assembly.GetExecutingAssembly().Location, "SlideShow.css", Nothing).ToString()
                 cssText = cssText.Replace("CssRelativePath", cssPath).Replace("PictureWidth", imgWidth.ToString)
                 cssText = cssText.Replace("wrapperWidth", wrapperWidth).Replace("PictureHeight", imgHeight.ToString)
@@ -1507,9 +1507,10 @@ Public Class WordHtmlToHtmls
         Dim FindReplace As New EvlevikRetail.Common.RegexExp.FindReplace(html)
         Try
             Dim i As Integer, newTag As String
-            ' regexExternalRef rejects a first character of #, |, h, f or [. So in-page anchors,
-            ' values starting with h or f, and bracketed tokens are not prefixed. chm::/ and
-            ' mailto: links are skipped too. The rest get the path from the page back to the root.
+            ' regexExternalRef rejects a first character of #, | or [ and links starting with
+            ' http:, https:, ftp: or file:. So in-page anchors, web and file links and bracketed
+            ' tokens are not prefixed. chm::/ and mailto: links are skipped too. The rest get the
+            ' path from the page back to the root.
             Dim searchToggle As ArrayList = FindReplace.GetMatchArrayList("<a\shref=""" & regexExternalRef, False, EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.RIGHT_TO_LEFT + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.IGNORE_CASE + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.SINGLE_LINE, False)
             For i = 0 To searchToggle.Count - 1
                 If searchToggle.Item(i).ToString.IndexOf("chm::/") = -1 AndAlso searchToggle.Item(i).ToString.IndexOf("mailto:") = -1 Then

@@ -72,6 +72,7 @@ Public Class EditorTests
             Dim properties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(form.Project)
             Dim langId As PropertyDescriptor = properties("LangId")
             Assert.Contains("1049 Russian (Russian Federation)", langId.Converter.GetStandardValues().Cast(Of String))
+            Assert.Contains("1031 German (Germany)", langId.Converter.GetStandardValues().Cast(Of String))
             Assert.True(langId.Converter.GetStandardValuesExclusive())
             Assert.IsType(Of FoldersEditor)(properties("ProjectPath").GetEditor(GetType(Drawing.Design.UITypeEditor)))
             Assert.IsType(Of FilesEditor)(properties("RegexFile").GetEditor(GetType(Drawing.Design.UITypeEditor)))

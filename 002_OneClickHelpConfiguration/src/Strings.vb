@@ -11,7 +11,7 @@ Public Class LangId
     ''' space.
     ''' </summary>
     Private _LangId() As String = New String() {"1033 English (USA)", "4105 English (Canada)", "1030 Danish", "2057 English (Great Breatn)", "1035 Finnish", _
-                                                "1036 French (France)", "1043 German (Germany)", "1037 Hebrew)", "1038 Hungarian)", "1040 Italian (Italy)", "1062 Latvian", _
+                                                "1036 French (France)", "1031 German (Germany)", "1037 Hebrew)", "1038 Hungarian)", "1040 Italian (Italy)", "1062 Latvian", _
                                                 "1063 Lithuanian", "1044 Norwegian (Bokmal)", "2068 Norwegian (Nynorsk)", "1045 Polish", "1049 Russian (Russian Federation)", _
                                                 "1046 Portuguese (Brazil))", "3082 Spanish (International sorting)", "1053 Swedish", "2077 Swedish (Finland)", _
                                                 "1054 Thai", "1055 Turkish", "1058 Ukrainian", "1066 Vietnamese"}

@@ -31,6 +31,7 @@ Public Class TextEdit
         ' in place while the dialog runs.
         TextForm.InputText = HtmlTemplate
         txtForm.ShowDialog()
+        txtForm.Dispose()
         Return TextForm.InputText
     End Function
 End Class

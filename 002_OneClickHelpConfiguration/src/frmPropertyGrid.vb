@@ -467,6 +467,9 @@ Public Class frmPropertyGrid
     End Sub
 
     Public Sub SaveConfiguration(ByVal Project As PropertyGrid)
+        ' The given project becomes the one this form edits and saves.
+        Me.Project = Project
+        PropertyGrid1.SelectedObject = Project
         SaveConfiguration(ConfigurationFile)
     End Sub
 

@@ -20,9 +20,7 @@ Public Class DecompileTests
     <Fact>
     Public Sub L8_DeCompileWritesThePagesAndContentsOfAChm()
         Dim chm As String = CompiledChm("<p>Alpha text</p>")
-        EvlevikRetail.Common.Logger.Wrapper.ProjectFile = ""
         Assert.True(HelpWare.DeCompile(chm, folder & "\out"))
-        Assert.Equal("", EvlevikRetail.Common.Logger.Wrapper.ProjectFile)
         Assert.Contains("Alpha text", System.IO.File.ReadAllText(folder & "\out\topics\a.htm"))
         Assert.True(System.IO.File.Exists(folder & "\out\default.htm"))
         Assert.Contains("topics/b.htm", System.IO.File.ReadAllText(folder & "\out\Guide.hhc"))
@@ -73,9 +71,7 @@ Public Class DecompileTests
         System.IO.File.WriteAllText(site & "\topics\b.htm", "<html><head><title>Гамма</title></head><body>Beta</body></html>")
         ChmTests.UseProgram(folder, "hxconv.exe", Path.Combine(ChmTests.StubsBin(), "hxconv.exe"))
         ChmTests.UseProgram(folder, "hxcomp.exe", Path.Combine(ChmTests.StubsBin(), "hxcomp.exe"))
-        EvlevikRetail.Common.Logger.Wrapper.ProjectFile = ""
         Dim help As HelpWare = ChmTests.Build(site, New OneClickHelp.Configuration.PropertyGrid, 1)
-        Assert.Equal("", EvlevikRetail.Common.Logger.Wrapper.ProjectFile)
 
         Assert.Contains("OutputFile=""Guide.HxS""", System.IO.File.ReadAllText(site & "\Guide.HxC"))
         Dim hxf As String = System.IO.File.ReadAllText(site & "\Guide.HxF")

@@ -55,7 +55,7 @@ Public Class SplitTests
 
     <Fact>
     Public Sub L1_SplitWritesThePageTreeWithItsSectionsAndResolvedLinks()
-        Dim export As String = WriteExport(folder, Body)
+        Dim export As String = WriteExport(folder, Body.Replace("Welcome to the guide.", "Welcome to the caf&eacute; guide."))
         Dim project As String = Split(folder, Settings(Path.Combine(folder, "proj"), export), export)
 
         Assert.Equal("", WordHtmlToHtmls.Bugs)
@@ -81,7 +81,7 @@ Public Class SplitTests
         Assert.Matches("<div id=""sc0""[^>]*><p>Run the installer.</p></div>", steps)
         Assert.Contains("_css/expand.js", steps)
         Assert.True(System.IO.File.Exists(project & "\h1_a_INSTALLATI\h2_b_STEPS\plus.gif"))
-        Assert.Contains("Welcome to the guide.", Text(project, "default.htm"))
+        Assert.Contains("Welcome to the caf&#233; guide.", Text(project, "default.htm"))
     End Sub
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports LanvaVel.HtmlHelp
 
-''' <summary>CHM projects (L2), their compilation (L3) and CHM collections (L10), and their rules.</summary>
+''' <summary>CHM projects, their compilation and CHM collections, and their rules.</summary>
 Public Class ChmTests
     Private ReadOnly folder As String = NewFolder()
 
@@ -49,7 +49,7 @@ Public Class ChmTests
     End Function
 
     <Fact>
-    Public Sub L2_BuildChmFilesWritesTheProjectContentsAndIndexOfAPageTree()
+    Public Sub BuildChmFilesWritesTheProjectContentsAndIndexOfAPageTree()
         Dim export As String = SplitTests.WriteExport(folder, SplitTests.Body)
         Dim settings = SplitTests.Settings(Path.Combine(folder, "proj"), export)
         Dim project As String = SplitTests.Split(folder, settings, export)
@@ -77,7 +77,7 @@ Public Class ChmTests
     End Sub
 
     <Fact>
-    Public Sub L3_CompileChmWritesTheChmThroughTheSettingsCompiler()
+    Public Sub CompileChmWritesTheChmThroughTheSettingsCompiler()
         Page(folder & "\site\default.htm", "Home")
         Page(folder & "\site\guide\a.htm", "Alpha")
         Page(folder & "\site\guide\b.htm", "Beta")
@@ -102,7 +102,7 @@ Public Class ChmTests
     End Sub
 
     <Fact>
-    Public Sub L10_CreateChmCollectionMergesTheChmFilesInSortedOrder()
+    Public Sub CreateChmCollectionMergesTheChmFilesInSortedOrder()
         Page(folder & "\site\default.htm", "Home")
         Build(Path.Combine(folder, "site"), New OneClickHelp.Configuration.PropertyGrid)
         UseProgram(folder, "hhc.exe", Path.Combine(StubsBin(), "hhc.exe"))

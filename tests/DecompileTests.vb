@@ -1,7 +1,7 @@
 Imports System.IO
 Imports LanvaVel.HtmlHelp
 
-''' <summary>Decompiling (L8), merging a CHM into one page (L9), Help 2 output (L6), and their rules.</summary>
+''' <summary>Decompiling, merging a CHM into one page, Help 2 output, and their rules.</summary>
 Public Class DecompileTests
     Private ReadOnly folder As String = NewFolder()
 
@@ -18,7 +18,7 @@ Public Class DecompileTests
     End Function
 
     <Fact>
-    Public Sub L8_DeCompileWritesThePagesAndContentsOfAChm()
+    Public Sub DeCompileWritesThePagesAndContentsOfAChm()
         Dim chm As String = CompiledChm("<p>Alpha text</p>")
         Assert.True(HelpWare.DeCompile(chm, folder & "\out"))
         Assert.Contains("Alpha text", System.IO.File.ReadAllText(folder & "\out\topics\a.htm"))
@@ -28,7 +28,7 @@ Public Class DecompileTests
     End Sub
 
     <Fact>
-    Public Sub L9_Chm2WordMergesTheTopicsInContentsOrderWithLinksAsAnchors()
+    Public Sub Chm2WordMergesTheTopicsInContentsOrderWithLinksAsAnchors()
         Dim chm As String = CompiledChm("<p>Colour text</p><a href=""b.htm"">to Beta</a>", "<a href=""topics/b.htm#part"">to the part</a>")
         HelpWare.DeCompile(chm, folder & "\out")
         Dim regexFile As String = Path.Combine(folder, "regex.txt")
@@ -63,7 +63,7 @@ Public Class DecompileTests
     End Sub
 
     <Fact>
-    Public Sub L6_Help2OutputConvertsTheChmProjectAndCompilesTheHxs()
+    Public Sub Help2OutputConvertsTheChmProjectAndCompilesTheHxs()
         Dim site As String = Path.Combine(folder, "site")
         Directory.CreateDirectory(site & "\topics")
         System.IO.File.WriteAllText(site & "\default.htm", "<html><head><title>Home</title></head><body>Home</body></html>")

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.ComponentModel
 Imports OneClickHelp.Configuration
 
-''' <summary>The project editor (jobs E1-E5) and the rules of its load and save.</summary>
+''' <summary>The project editor and the rules of its load and save.</summary>
 Public Class EditorTests
     Private ReadOnly folder As String = NewFolder()
 
@@ -22,7 +22,7 @@ Public Class EditorTests
     End Function
 
     <Fact>
-    Public Sub E1_OpeningAnOldProjectUpgradesItAndShowsItsValues()
+    Public Sub OpeningAnOldProjectUpgradesItAndShowsItsValues()
         Dim file As String = ProjectFile()
         Dim old As String = System.IO.File.ReadAllText(file).Replace("<add key=""HtmlTemplate"" value=""""", "<add key=""Body"" value=""&lt;p&gt;varContent""")
         old = old.Replace("    <add key=""SpanTag"" value=""True"" />" & vbLf, "")
@@ -66,7 +66,7 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub E2_EditingInTheGridMarksTheProjectDirty()
+    Public Sub EditingInTheGridMarksTheProjectDirty()
         Using form As New frmPropertyGrid(ProjectFile())
             form.Show()
             Dim properties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(form.Project)
@@ -86,7 +86,7 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub E3_SaveWritesEveryValueToItsSectionAndSaysSo()
+    Public Sub SaveWritesEveryValueToItsSectionAndSaysSo()
         Dim file As String = ProjectFile()
         Using form As New frmPropertyGrid(file)
             form.Show()
@@ -112,7 +112,7 @@ Public Class EditorTests
     <InlineData(DialogResult.Yes, "Saved", False)>
     <InlineData(DialogResult.No, "Guide", False)>
     <InlineData(DialogResult.Cancel, "Guide", True)>
-    Public Sub E4_ExitOnAChangedProjectAsksToSave(ByVal answer As DialogResult, ByVal caption As String, ByVal staysOpen As Boolean)
+    Public Sub ExitOnAChangedProjectAsksToSave(ByVal answer As DialogResult, ByVal caption As String, ByVal staysOpen As Boolean)
         Dim file As String = ProjectFile()
         Using form As New frmPropertyGrid(file)
             form.Show()
@@ -126,7 +126,7 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub E5_DoubleClickOnThePathOpensTheFileInTheViewer()
+    Public Sub DoubleClickOnThePathOpensTheFileInTheViewer()
         Dim file As String = ProjectFile()
         Dim bin As String = Path.Combine(folder, "bin")
         Directory.CreateDirectory(bin)

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports LanvaVel.HtmlHelp
 
-''' <summary>Header and footer of a saved page (L11), the licence check (L12) and the line viewer (L13).</summary>
+''' <summary>Header and footer of a saved page, the licence check and the line viewer.</summary>
 Public Class PageToolTests
     Private ReadOnly folder As String = NewFolder()
 
@@ -11,7 +11,7 @@ Public Class PageToolTests
         "</body></html>"
 
     <Fact>
-    Public Sub L11_GetHeaderFooterReturnsTheHeaderOfASavedPage()
+    Public Sub GetHeaderFooterReturnsTheHeaderOfASavedPage()
         Dim file As String = Path.Combine(folder, "header.htm")
         System.IO.File.WriteAllText(file, HeaderFile)
         Dim header As String = HelpWare.GetHeaderFooter(file, True)
@@ -41,7 +41,7 @@ Public Class PageToolTests
     End Sub
 
     <Fact>
-    Public Sub L12_TheLicenceCheckRefusesAndGivesTheDemoText()
+    Public Sub TheLicenceCheckRefusesAndGivesTheDemoText()
         Dim license As New License()
         Assert.False(license.IsLicenseValid())
         Assert.Equal(Strings.DemoLicense, license.licenseInfo)
@@ -59,7 +59,7 @@ Public Class PageToolTests
     End Function
 
     <Fact>
-    Public Sub L13_TheLineViewerShowsLineNOfEachPageAndTheTextFromColumnM()
+    Public Sub TheLineViewerShowsLineNOfEachPageAndTheTextFromColumnM()
         Using viewer As LineFromFile = NewViewer("<html>" & vbCrLf & "<body>first page</body>", "<html>" & vbCrLf & "<body>second page</body>")
             viewer.Show()
             Dim text = Function(name As String) viewer.Controls(name).Text

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports LanvaVel.HtmlHelp
 
-''' <summary>Splitting a word-processor HTML export into a page tree (job L1) and its rules.</summary>
+''' <summary>Splitting a word-processor HTML export into a page tree and its rules.</summary>
 Public Class SplitTests
     Private ReadOnly folder As String = NewFolder()
 
@@ -54,7 +54,7 @@ Public Class SplitTests
     End Function
 
     <Fact>
-    Public Sub L1_SplitWritesThePageTreeWithItsSectionsAndResolvedLinks()
+    Public Sub SplitWritesThePageTreeWithItsSectionsAndResolvedLinks()
         Dim export As String = WriteExport(folder, Body.Replace("Welcome to the guide.", "Welcome to the caf&eacute; guide."))
         Dim project As String = Split(folder, Settings(Path.Combine(folder, "proj"), export), export)
 

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports LanvaVel.HtmlHelp
 
-''' <summary>Web (L4), ASP.NET (L5) and Help 3 (L7) outputs, and their rules.</summary>
+''' <summary>Web, ASP.NET and Help 3 outputs, and their rules.</summary>
 Public Class WebTests
     Private ReadOnly folder As String = NewFolder()
 
@@ -21,7 +21,7 @@ Public Class WebTests
     End Function
 
     <Fact>
-    Public Sub L4_HtmlOutputWritesTheIndexTheContentsPageAndTheTree()
+    Public Sub HtmlOutputWritesTheIndexTheContentsPageAndTheTree()
         Dim settings = SplitAs("HTML")
         ChmTests.Build(Path.Combine(folder, "proj"), settings)
         Assert.Contains("<meta content=OneClickHelpIndex name=1ch_index><title>Guide</title>", Text("index.html"))
@@ -50,7 +50,7 @@ Public Class WebTests
     End Sub
 
     <Fact>
-    Public Sub L5_AspxOutputWritesTheSiteMapTheMasterPageAndOneAspxPerPage()
+    Public Sub AspxOutputWritesTheSiteMapTheMasterPageAndOneAspxPerPage()
         Dim settings = SplitAs("ASPX", "<%@ Page Language=""C#"" MasterPageFile=""~/MasterPage.master"" CULTURE %><html><head><title>varTitle</title>varCss</head><body><asp:Content ContentPlaceHolderID=""ContentPlaceHolder1"" runat=""server"">varContent</asp:Content></body></html>")
         ChmTests.Build(Path.Combine(folder, "proj"), settings)
 
@@ -85,7 +85,7 @@ Public Class WebTests
     End Sub
 
     <Fact>
-    Public Sub L7_Help3FillsTheIdsOfEachPageAndLinksThemByID()
+    Public Sub Help3FillsTheIdsOfEachPageAndLinksThemByID()
         Dim settings = SplitAs("Help3", Help3Template)
         settings.SiteMap = "Guide"
         ChmTests.Build(Path.Combine(folder, "proj"), settings)

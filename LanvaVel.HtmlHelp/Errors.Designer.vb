@@ -32,7 +32,7 @@ Public Class StringsEn
 End Class
 
 Public Class Errors
-    Public Shared d As String = "Ошибка! "
+    Public Shared Errors As String = "Ошибка! "
     Public Shared DataErrors As String = "Ошибки во входых данных!"
     Public Shared CompileChm_2 As String = "Файл hhc.exe для компиляции проекта - не найден! Место расположение этого файла, описывается ключом""hhc.exe"" в конфигурационнос файле OneClickHelp." & vbCrLf & "Смотри требования к дополнительным программам для работы с OneClickHelp"
     Public Shared ConversionChmFile_2 As String = "The file hxconv.exe for project compilation - is not found! The place of this file, is described by a key  hxconv.exe in configuration file OneClickHelp." & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & " Look requirements to additional the program to work with OneClickHelp"

@@ -40,7 +40,7 @@ Partial Public Class HelpWare
         If pathName Is Nothing OrElse pathName = "" OrElse Not Directory.Exists(pathName) Then Exit Function
 
         Try
-            Dim patname_old As String = pathName
+            Dim pathName_old As String = pathName
 
             ' For a folder, the text after the last dot counts as an extension and is dropped.
             ' "C:\proj\My Docs.old" gives "My Docs" and "C:\proj\".
@@ -56,8 +56,8 @@ Partial Public Class HelpWare
                 ' (bare names) are filled.
                 Dim arrSize As Integer = Common.replacementsList.GetUpperBound(1) + 2
                 ReDim Preserve Common.replacementsList(1, arrSize)
-                Common.replacementsList(0, arrSize - 1) = FilesAndDir.GetRelativePathFromCurrentFile(pathName, patname_old, Common.m_projectPath)
-                Common.replacementsList(1, arrSize - 1) = FilesAndDir.GetRelativePathFromCurrentFile(patname_old, pathName, Common.m_projectPath)
+                Common.replacementsList(0, arrSize - 1) = FilesAndDir.GetRelativePathFromCurrentFile(pathName, pathName_old, Common.m_projectPath)
+                Common.replacementsList(1, arrSize - 1) = FilesAndDir.GetRelativePathFromCurrentFile(pathName_old, pathName, Common.m_projectPath)
                 ' The old name is encoded the way it appears in links: spaces as %20, # as %23
                 ' and & as "and".
                 Common.replacementsList(0, arrSize) = fileName_old.Replace(" ", "%20").Replace("#", "%23").Replace("&", "and")
@@ -65,11 +65,11 @@ Partial Public Class HelpWare
 
                 ' Option Compare Text makes this comparison case-insensitive, so a change of
                 ' letter case alone does not rename the folder.
-                If pathName <> patname_old Then
+                If pathName <> pathName_old Then
                     ' RenameDirectory fails when the target already exists, so any folder at
                     ' the new name is removed first.
                     FilesAndDir.DeleteDir(pathName, True)
-                    My.Computer.FileSystem.RenameDirectory(directory:=patname_old,
+                    My.Computer.FileSystem.RenameDirectory(directory:=pathName_old,
                                                            newName:=Path.GetFileName(pathName))
                 End If
             End If
@@ -104,7 +104,7 @@ Partial Public Class HelpWare
         End If
 
         Try
-            Dim patname_old As String = pathName
+            Dim pathName_old As String = pathName
             Dim fileName As String = Path.GetFileNameWithoutExtension(pathName)
             Dim folderName As String = Path.GetDirectoryName(pathName) & "\"
 
@@ -114,7 +114,7 @@ Partial Public Class HelpWare
                 FilesAndDir.DeleteDir(pathName, True)
                 ' Rename is the Visual Basic file-system call, which renames folders as well
                 ' as files.
-                Rename(patname_old, pathName)
+                Rename(pathName_old, pathName)
             End If
             GetHtmlSafeLastFolderName = pathName
         Catch ex As Exception

@@ -358,7 +358,6 @@ Partial Public Class HelpWare
             'declaration
             Dim i As Integer 'loop counter
             Dim tempPage As String 'temporary process
-            Dim tempSiteMap As String 'temporary process
             Dim aspxFile As String 'template page
             Dim siteMapFile, sitemapFileXml As String 'for search in the web.sitemap file
             Dim nodeWebSitemapName, nodeWebSiteMapXml As String 'for search element

@@ -8,7 +8,7 @@ Imports System.IO
 
 Imports EvlevikRetail.Common.IO
 Imports System.Windows.Forms
-Imports OneClickHelp.Configurator
+Imports OneClickHelp.Configuration
 Partial Public Class HelpWare
 
     ''' <summary>
@@ -302,17 +302,17 @@ Partial Public Class HelpWare
             GetListFilesForHHP(fileObj)
 
             If Not (fileObj.Count = 0 AndAlso folderObj.Count = 0) Then
-                Dim fo, fi As Integer
+                Dim folderCount, fileCount As Integer
                 If folderObj Is Nothing OrElse folderObj.Count = 0 Then
-                    fo = 0
-                Else : fo = folderObj.Count
+                    folderCount = 0
+                Else : folderCount = folderObj.Count
                 End If
                 If fileObj Is Nothing OrElse fileObj.Count = 0 Then
-                    fi = 0
-                Else : fi = fileObj.Count
+                    fileCount = 0
+                Else : fileCount = fileObj.Count
                 End If
 
-                BuildChapter(pathName, Common.m_projectPath, chapterName, fi, fo, depth)
+                BuildChapter(pathName, Common.m_projectPath, chapterName, fileCount, folderCount, depth)
             End If
 
             RemoveItemFromArray(fileObj, chapterName)

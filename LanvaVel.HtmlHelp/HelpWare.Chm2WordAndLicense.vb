@@ -38,15 +38,15 @@ Partial Public Class HelpWare
         Dim topicsPhysicalFiles As ArrayList
         Dim RegExpr As String = "local""\svalue="""">|local""\svalue="".*?.htm.*?"">"
         Dim RegExpr_hhk As String = "Url\s?=\s?"".*?.htm.?"""
-        Dim word24 As StringBuilder = New StringBuilder
-        Dim asamis As New EvlevikRetail.Common.IO.Streams
+        Dim mergedHtml As StringBuilder = New StringBuilder
+        Dim streams As New EvlevikRetail.Common.IO.Streams
         Dim getFiles As String()
         Dim extension As String
 
         Dim i As Integer
         Dim chmCharset As String = String.Empty
         Dim links As String() = {}
-        Dim RegexServers As String()
+        Dim regexRules As String()
         Dim Text2Convert As String
         Dim encoding As String
         Dim encodingName As String
@@ -87,7 +87,7 @@ Partial Public Class HelpWare
 
             topicsPhysicalFiles = dataToConvert.GetMatchArrayList(RegExpr)
 
-            RegexServers = FilesAndDir.FileToArray(regexFile, vbCrLf, FilesAndDir.Codes.UTF8)
+            regexRules = FilesAndDir.FileToArray(regexFile, vbCrLf, FilesAndDir.Codes.UTF8)
 
             Text2Convert = ""
             encodingName = ""
@@ -120,12 +120,12 @@ Partial Public Class HelpWare
                     End If
 
                     dataToConvert.TextToParse = Text2Convert
-                    If RegexServers IsNot Nothing Then
-                        For k As Integer = 0 To RegexServers.Length - 1
-                            If RegexServers(k).IndexOf("\" & "#") >= 0 Then
-                                RegexServers(k) = RegexServers(k).Replace("\" & "#", "<<<<<<%%%>>>>>>")
+                    If regexRules IsNot Nothing Then
+                        For k As Integer = 0 To regexRules.Length - 1
+                            If regexRules(k).IndexOf("\" & "#") >= 0 Then
+                                regexRules(k) = regexRules(k).Replace("\" & "#", "<<<<<<%%%>>>>>>")
                             End If
-                            Dim arr = RegexServers(k).Split("#"c)
+                            Dim arr = regexRules(k).Split("#"c)
                             If arr.Length = 3 AndAlso arr(0).Length >= 1 Then
                                 arr(0) = arr(0).Replace("<<<<<<%%%>>>>>>", "\#")
                                 Dim rgx = New Regex(arr(0), CType(FindReplace.GetRegexOptionsNumber(arr(2)), RegexOptions))
@@ -155,7 +155,7 @@ Partial Public Class HelpWare
 
                     Dim matches0 As String = dataToConvert.GetOneMatch("<body.*?>")
                     If i = 0 Then
-                        chmCharset = dataToConvert.GetOneMatch("charset=(.*?)""", False, CType(65, FindReplace.regexExpOptions))
+                        chmCharset = dataToConvert.GetOneMatch("charset=(.*?)""", False, FindReplace.regexExpOptions.Normal)
                         chmCharset = chmCharset.Replace("charset=", "").Replace("""", "")
 
                         Text2Convert = dataToConvert.GetOneMatch("<html.*?</body>")
@@ -268,12 +268,12 @@ Partial Public Class HelpWare
                         Text2Convert = Regex.Replace(Text2Convert, "\.\./((?:\.\./)*)", "$1")
                     Next
 
-                    Dim sx = ""
+                    Dim writeError = ""
                     fileExt = encodingName
                     If fileExt = "Default" Then
-                        FilesAndDir.WriteFile(CStr(topicsPhysicalFiles(i)), Text2Convert, System.Text.Encoding.Default, False, sx)
+                        FilesAndDir.WriteFile(CStr(topicsPhysicalFiles(i)), Text2Convert, System.Text.Encoding.Default, False, writeError)
                     ElseIf fileExt = "UTF8" Then
-                        FilesAndDir.WriteFile(CStr(topicsPhysicalFiles(i)), Text2Convert, System.Text.Encoding.UTF8, False, sx)
+                        FilesAndDir.WriteFile(CStr(topicsPhysicalFiles(i)), Text2Convert, System.Text.Encoding.UTF8, False, writeError)
                     End If
 
 
@@ -281,7 +281,7 @@ Partial Public Class HelpWare
 
 
             Next
-            word24 = word24.Append("<html><body>" & vbCrLf)
+            mergedHtml = mergedHtml.Append("<html><body>" & vbCrLf)
             For i = 0 To topicsPhysicalFiles.Count - 1
                 Dim fileConent As String = ""
 
@@ -289,32 +289,32 @@ Partial Public Class HelpWare
 
                 If fileExt = "Default" Then
                     fileConent = FilesAndDir.FileToString(CStr(topicsPhysicalFiles(i)), System.Text.Encoding.Default)
-                    word24 = word24.Append(fileConent)
+                    mergedHtml = mergedHtml.Append(fileConent)
                 ElseIf fileExt = "UTF8" Then
                     fileConent = FilesAndDir.FileToString(CStr(topicsPhysicalFiles(i)), System.Text.Encoding.UTF8)
-                    word24 = word24.Append(fileConent)
+                    mergedHtml = mergedHtml.Append(fileConent)
                 End If
             Next
-            word24 = word24.Append(vbCrLf & "</body>" & vbCrLf & "</html>")
+            mergedHtml = mergedHtml.Append(vbCrLf & "</body>" & vbCrLf & "</html>")
 
-            word24 = word24.Replace("<p>&nbsp;</p>", "<p></p>")
-            word24 = word24.Replace(Chr(160), " ")
-            word24 = word24.Replace("&nbsp;", " ").Replace("&#160;", " ")
+            mergedHtml = mergedHtml.Replace("<p>&nbsp;</p>", "<p></p>")
+            mergedHtml = mergedHtml.Replace(Chr(160), " ")
+            mergedHtml = mergedHtml.Replace("&nbsp;", " ").Replace("&#160;", " ")
 
             projectPath = Path.GetDirectoryName(CStr(topicsPhysicalFiles(0)))
 
             If chmCharset = "UTF-8" Then
-                asamis.StringBuilderToFile(word24, projectPath & "\" & Path.GetFileNameWithoutExtension(chmFile) & ".html", EvlevikRetail.Common.Coding.Encode.UTF8noBOM, EvlevikRetail.Common.Coding.CodePage.UseEncode)
+                streams.StringBuilderToFile(mergedHtml, projectPath & "\" & Path.GetFileNameWithoutExtension(chmFile) & ".html", EvlevikRetail.Common.Coding.Encode.UTF8noBOM, EvlevikRetail.Common.Coding.CodePage.UseEncode)
             Else
-                asamis.StringBuilderToFile(word24, projectPath & "\" & Path.GetFileNameWithoutExtension(chmFile) & ".html", EvlevikRetail.Common.Coding.Encode.Default, EvlevikRetail.Common.Coding.CodePage.UseEncode)
+                streams.StringBuilderToFile(mergedHtml, projectPath & "\" & Path.GetFileNameWithoutExtension(chmFile) & ".html", EvlevikRetail.Common.Coding.Encode.Default, EvlevikRetail.Common.Coding.CodePage.UseEncode)
             End If
 
-            word24 = Nothing
+            mergedHtml = Nothing
 
             Return projectPath & "\" & Path.GetFileNameWithoutExtension(chmFile) & ".html"
         Catch ex As Exception
             Dim meName = System.Reflection.MethodBase.GetCurrentMethod().Name
-            Throw New Exception(StringsEn.ErrorIn & meName & " " & StringsEn.TTChm2Word & Chr(13) & Chr(10) & StringsEn.ErrorDetails & Chr(13) & Chr(10) & "chmFile = " & chmFile.ToString() & Chr(13) & Chr(10) & "projectPath = " & projectPath.ToString() & Chr(13) & Chr(10) & "RegexFile = " & regexFile.ToString() & Chr(13) & Chr(10) & FixIt.ErrorDetails(ex))
+            Throw New Exception(StringsEn.ErrorIn & meName & " " & StringsEn.TTChm2Word & vbCrLf & StringsEn.ErrorDetails & vbCrLf & "chmFile = " & chmFile.ToString() & vbCrLf & "projectPath = " & projectPath.ToString() & vbCrLf & "RegexFile = " & regexFile.ToString() & vbCrLf & FixIt.ErrorDetails(ex))
         Finally
             If (Not dataToConvert Is Nothing) Then
                 dataToConvert = Nothing

@@ -207,11 +207,11 @@ Partial Public Class HelpWare
         If arrBooksPages Is Nothing OrElse arrBooksPages.Count = 0 Then Return False
         Dim i As Integer
         'Init
-        Dim sS As EvlevikRetail.Common.IO.Streams = Nothing
+        Dim streams As EvlevikRetail.Common.IO.Streams = Nothing
         'Checks
         If arrBooksPages Is Nothing OrElse arrBooksPages.Count = 0 Then Return False
         Try
-            sS = New EvlevikRetail.Common.IO.Streams
+            streams = New EvlevikRetail.Common.IO.Streams
             'Set the project title
             'Update the index file
             index = index.Replace("|TITLE|", m_title)
@@ -226,7 +226,7 @@ Partial Public Class HelpWare
                 If FilesAndDir.FileToString(Common.m_projectPath & "\index.html", 2, "") _
                 .IndexOf("<meta content=OneClickHelpIndex name=1ch_index>") <= 1 Then GoTo NextIndexFile
             End If
-            sS.StringBuilderToFile(sb, Common.m_projectPath & "\index.html", EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
+            streams.StringBuilderToFile(sb, Common.m_projectPath & "\index.html", EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
             GoTo EndOfUpdate
 NextIndexFile:
             ' index1.html to index1000.html are tried in turn, and the first one that is missing
@@ -237,11 +237,11 @@ NextIndexFile:
                     If FilesAndDir.FileToString(Common.m_projectPath & "\index" & CStr(i) & ".html", 2, "") _
                     .IndexOf("<meta content=OneClickHelpIndex name=1ch_index>") <= 1 Then Continue For
                 End If
-                sS.StringBuilderToFile(sb, Common.m_projectPath & "\index" & CStr(i) & ".html", EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
+                streams.StringBuilderToFile(sb, Common.m_projectPath & "\index" & CStr(i) & ".html", EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
                 Exit For
             Next
 EndOfUpdate:
-            sS = Nothing
+            streams = Nothing
             'Parse the tree and update contents fiels
             Dim headerTempl As String = Common.contentsHeader
             Dim s As New Text.StringBuilder(headerTempl)
@@ -281,9 +281,9 @@ EndOfUpdate:
                 End If
             Next
             'Put contents file
-            sS = New EvlevikRetail.Common.IO.Streams
+            streams = New EvlevikRetail.Common.IO.Streams
             ' contentsFile must already hold the target path before this runs.
-            sS.StringBuilderToFile(s, contentsFile, EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
+            streams.StringBuilderToFile(s, contentsFile, EvlevikRetail.Common.Coding.Encode.ASCII, Nothing)
             'Success
             Return True
         Catch ex As Exception
@@ -292,7 +292,7 @@ EndOfUpdate:
                 "arrBooksPages " & ControlChars.NewLine & _
                 EvlevikRetail.Common.Logger.FixIt.ErrorDetails(ex))
         Finally
-            If sS IsNot Nothing Then sS = Nothing
+            If streams IsNot Nothing Then streams = Nothing
         End Try
     End Function
 #End Region

@@ -358,9 +358,9 @@ Public Class WordHtmlToHtmls
                     Dim arrListFiles2 As ArrayList = New ArrayList, fileNameWithoutExtension As String = IO.Path.GetFileNameWithoutExtension(htmlFileName), str3 As String = "", index As Integer
                     EvlevikRetail.Common.IO.FilesAndDir.GetFilesListByFilter(IO.Path.GetDirectoryName(htmlFileName), arrListFiles2, 0, "*.png *.jpg *.gif", str3, fileNameWithoutExtension, True)
                     index = 0
-                    Dim exp1 As Integer = (arrListFiles2.Count - 1)
+                    Dim lastIndex As Integer = (arrListFiles2.Count - 1)
                     index = 0
-                    Do While (index <= exp1)
+                    Do While (index <= lastIndex)
                         FileCopy(CStr(arrListFiles2.Item(index)), (Me.m_projectPath & "\" & IO.Path.GetFileName(CStr(arrListFiles2.Item(index)))))
                         index = (index + 1)
 
@@ -618,15 +618,15 @@ Public Class WordHtmlToHtmls
                 strCss = strCss.Replace("<style>", "").Replace("</style>", "").Replace("<!--", "").Replace("-->", "")
                 strCss = strCss.Replace("Section1" & vbCrLf, "Section1")
 
-                Dim str0 As String
+                Dim pageStyle As String
                 FindReplace.TextToParse = strCss
-                str0 = FindReplace.GetOneMatch("@page.Section1.*;}", False, EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.IGNORE_CASE + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.SINGLE_LINE)
+                pageStyle = FindReplace.GetOneMatch("@page.Section1.*;}", False, EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.IGNORE_CASE + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.SINGLE_LINE)
 
 
-                If Not (str0 Is Nothing) AndAlso str0 <> "" Then
-                    FindReplace.TextToParse = str0
-                    str0 = FindReplace.GetOneMatch("margin.*;}", False, EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.IGNORE_CASE + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.SINGLE_LINE).Replace(";}", "")
-                    strCss = strCss.Replace("page:Section1", str0)
+                If Not (pageStyle Is Nothing) AndAlso pageStyle <> "" Then
+                    FindReplace.TextToParse = pageStyle
+                    pageStyle = FindReplace.GetOneMatch("margin.*;}", False, EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.IGNORE_CASE + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.SINGLE_LINE).Replace(";}", "")
+                    strCss = strCss.Replace("page:Section1", pageStyle)
                 End If
                 EvlevikRetail.Common.IO.FilesAndDir.WriteFile(projectPath & "\_css\_style.css", strCss, "")
 
@@ -1018,7 +1018,6 @@ Public Class WordHtmlToHtmls
             Dim arrSrc As ArrayList = FindReplace.GetMatchArrayList("<p\sclass=SlideStart>.*?<p\sclass=SlideEnd>", False, EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.RIGHT_TO_LEFT + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.IGNORE_CASE + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.SINGLE_LINE, False)
             If arrSrc Is Nothing OrElse arrSrc.Count = 0 Then Return False
             For i = 0 To arrSrc.Count - 1
-                Dim oi As String = arrSrc(i)
                 FindReplace.TextToParse = arrSrc(i)
 
 
@@ -1119,9 +1118,9 @@ Public Class WordHtmlToHtmls
                         ' the value returned for the picture. It is saved as <name>Small.jpg
                         ' beside the picture, resolved under ProjectPath with ../ dropped and /
                         ' turned into \.
-                        Dim scaconePict As String = CInt(p * Images.CalculateAspectRatioAndSetDimensions(Images.LoadImageFile(Common.Project.ProjectPath & "\" & img.Replace("../", "").Replace("/", "\")))).ToString
+                        Dim thumbWidth As String = CInt(p * Images.CalculateAspectRatioAndSetDimensions(Images.LoadImageFile(Common.Project.ProjectPath & "\" & img.Replace("../", "").Replace("/", "\")))).ToString
 
-                        Images.ImageSaveAs(Images.LoadImageFile(Common.Project.ProjectPath & "\" & img.Replace("../", "").Replace("/", "\")), Common.Project.ProjectPath & "\" & IO.Path.GetDirectoryName(img).Replace("/", "\").Replace("..\", "") & "\" & smallPictureName & "Small.jpg", "Jpeg", "75", True, scaconePict, p.ToString)
+                        Images.ImageSaveAs(Images.LoadImageFile(Common.Project.ProjectPath & "\" & img.Replace("../", "").Replace("/", "\")), Common.Project.ProjectPath & "\" & IO.Path.GetDirectoryName(img).Replace("/", "\").Replace("..\", "") & "\" & smallPictureName & "Small.jpg", "Jpeg", "75", True, thumbWidth, p.ToString)
                         Y += 1
 
                         FindReplace.TextToParse = arrTR(Y)
@@ -1245,7 +1244,7 @@ Public Class WordHtmlToHtmls
     Public Shared Function RemoveSpan(ByRef sb As StringBuilder) As String
         If sb Is Nothing Then Return ""
         Try
-            Dim sInvol As String
+            Dim spanText As String
             ' Matches come from a copy with a CRLF before each attributed span. A match that
             ' contains such a span includes that CRLF, so it is not found in sb and is left alone.
             ' Empty content becomes one space so neighbouring words stay apart. The result is in
@@ -1254,9 +1253,9 @@ Public Class WordHtmlToHtmls
             Dim arrSrc As ArrayList = FindReplace.GetMatchArrayList("<span>(.\w*.|.*?)</span>", False, EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.IGNORE_CASE + EvlevikRetail.Common.RegexExp.FindReplace.regexExpOptions.SINGLE_LINE, False)
             If arrSrc Is Nothing OrElse arrSrc.Count = 0 Then Return ""
             For i = 0 To arrSrc.Count - 1
-                sInvol = arrSrc(i).Replace("<span>", "").Replace("</span>", "")
-                If sInvol = "" Then sInvol = " "
-                sb = sb.Replace(CStr(arrSrc(i)), sInvol)
+                spanText = arrSrc(i).Replace("<span>", "").Replace("</span>", "")
+                If spanText = "" Then spanText = " "
+                sb = sb.Replace(CStr(arrSrc(i)), spanText)
             Next
             Return ""
 

@@ -251,211 +251,211 @@ Public Class frmPropertyGrid
                 WriteEncodedFile(configurationFile, configurationString, System.Text.Encoding.UTF8, False, "")
             End If
 
-            Dim sof = New EvlevikRetail.Common.XML.AppSettings(configurationFile, True, "", "Collection")
+            Dim settings = New EvlevikRetail.Common.XML.AppSettings(configurationFile, True, "", "Collection")
 
             ' Запись в секции "Collection".
-            sof.APPSETTINGS_ELEMENT = "configuration//Collection"
-            sof.Update("ChmCollectionSortList", Project.ChmCollectionSortList)
+            settings.APPSETTINGS_ELEMENT = "configuration//Collection"
+            settings.Update("ChmCollectionSortList", Project.ChmCollectionSortList)
 
             ' Далее работаем с секцией "Decompilation"
-            sof.APPSETTINGS_ELEMENT = "configuration//Decompilation"
-            sof.Update("HxsCompilation", CStr(Project.HxsCompilation))
+            settings.APPSETTINGS_ELEMENT = "configuration//Decompilation"
+            settings.Update("HxsCompilation", CStr(Project.HxsCompilation))
 
             ' Если ключа не сущетсвует, то создаём его, как совместимость со старыми проектами.
-            sof.APPSETTINGS_ELEMENT = "configuration//Chm2Word"
+            settings.APPSETTINGS_ELEMENT = "configuration//Chm2Word"
             ' Update is expected to throw when the key is absent from an older file, and the Catch
             ' then adds it. Add takes its section from SectionElement while Update uses
             ' APPSETTINGS_ELEMENT, so both must name the same section.
             Try
-                sof.Update("IsOpenWordFile", CStr(Project.IsOpenWordFile))
+                settings.Update("IsOpenWordFile", CStr(Project.IsOpenWordFile))
             Catch ex As Exception
-                sof.SectionElement = "configuration//Chm2Word"
-                sof.Add("IsOpenWordFile", CStr(Project.IsOpenWordFile), "", "")
+                settings.SectionElement = "configuration//Chm2Word"
+                settings.Add("IsOpenWordFile", CStr(Project.IsOpenWordFile), "", "")
             End Try
             Try
-                sof.Update("RegexFile", Project.RegexFile)
+                settings.Update("RegexFile", Project.RegexFile)
             Catch ex As Exception
-                sof.SectionElement = "configuration//Chm2Word"
-                sof.Add("RegexFile", Project.RegexFile, "", "")
+                settings.SectionElement = "configuration//Chm2Word"
+                settings.Add("RegexFile", Project.RegexFile, "", "")
             End Try
             Try
-                sof.Update("AfterDeCompile", Project.ProgramAfterDeCompile)
+                settings.Update("AfterDeCompile", Project.ProgramAfterDeCompile)
             Catch ex As Exception
-                sof.SectionElement = "configuration//Chm2Word"
-                sof.Add("AfterDeCompile", Project.ProgramAfterDeCompile, "", "")
+                settings.SectionElement = "configuration//Chm2Word"
+                settings.Add("AfterDeCompile", Project.ProgramAfterDeCompile, "", "")
             End Try
 
             ' Далее будет рабочая секция, нужно сделать явное присваивление секции.
-            sof.APPSETTINGS_ELEMENT = "configuration//ProjectSettings"
+            settings.APPSETTINGS_ELEMENT = "configuration//ProjectSettings"
             ' These Updates have no Add fallback. If one of these keys is missing, the whole save
-            ' stops, nothing from sof is saved, and IsDirty stays set.
-            sof.Update("FileFolder", Project.FileFolder)
-            sof.Update("Filter", Project.Filter)
-            sof.Update("ProjectPath", Project.ProjectPath)
-            sof.Update("ChmCaption", Project.ChmCaption)
-            sof.Update("FolderName", Project.FolderName)
-            sof.Update("OpenHelp", CStr(Project.OpenHelp))
-            sof.Update("TypeCompiledHelp", Project.TypeCompiledHelp)
-            sof.Update("LangId", Project.LangId)
-            sof.Update("NavigationImagesPath", Project.NavigationImagesPath)
-            sof.Update("CssFile", Project.CssFile)
-            sof.Update("ActiveTabPage", Project.ActiveTabPage)
-            sof.Update("RegexSkipFolders", Project.RegexSkipFolders)
+            ' stops, nothing from settings is saved, and IsDirty stays set.
+            settings.Update("FileFolder", Project.FileFolder)
+            settings.Update("Filter", Project.Filter)
+            settings.Update("ProjectPath", Project.ProjectPath)
+            settings.Update("ChmCaption", Project.ChmCaption)
+            settings.Update("FolderName", Project.FolderName)
+            settings.Update("OpenHelp", CStr(Project.OpenHelp))
+            settings.Update("TypeCompiledHelp", Project.TypeCompiledHelp)
+            settings.Update("LangId", Project.LangId)
+            settings.Update("NavigationImagesPath", Project.NavigationImagesPath)
+            settings.Update("CssFile", Project.CssFile)
+            settings.Update("ActiveTabPage", Project.ActiveTabPage)
+            settings.Update("RegexSkipFolders", Project.RegexSkipFolders)
 
             ' Далее работаем с секцией "Html Help"
-            sof.APPSETTINGS_ELEMENT = "configuration//HtmlHelp"
-            sof.Update("startPages", Project.startPages)
-            sof.Update("defaultPage", Project.defaultPage)
-            sof.Update("homePage", Project.homePage)
-            sof.Update("Jump1Text", Project.Jump1Text)
-            sof.Update("Jump1Url", Project.Jump1Url)
-            sof.Update("Jump2Text", Project.Jump2Text)
-            sof.Update("Jump2Url", Project.Jump2Url)
-            sof.Update("BookType", CStr(Project.BookType))
-            sof.Update("BookTypeHtml", CStr(Project.BookTypeHtml))
+            settings.APPSETTINGS_ELEMENT = "configuration//HtmlHelp"
+            settings.Update("startPages", Project.startPages)
+            settings.Update("defaultPage", Project.defaultPage)
+            settings.Update("homePage", Project.homePage)
+            settings.Update("Jump1Text", Project.Jump1Text)
+            settings.Update("Jump1Url", Project.Jump1Url)
+            settings.Update("Jump2Text", Project.Jump2Text)
+            settings.Update("Jump2Url", Project.Jump2Url)
+            settings.Update("BookType", CStr(Project.BookType))
+            settings.Update("BookTypeHtml", CStr(Project.BookTypeHtml))
 
             ' Если нужного ключа нет, то создаём его.
             Try
-                sof.Update("HhpMainLineEnd", Project.HhpMainLineEnd)
+                settings.Update("HhpMainLineEnd", Project.HhpMainLineEnd)
             Catch ex As Exception
-                sof.SectionElement = "configuration//HtmlHelp"
-                sof.Add("HhpMainLineEnd", Project.HhpMainLineEnd, "", "")
+                settings.SectionElement = "configuration//HtmlHelp"
+                settings.Add("HhpMainLineEnd", Project.HhpMainLineEnd, "", "")
             End Try
 
             ' Если нужного ключа нет, то создаём его.
             Try
-                sof.Update("SiteMap", Project.SiteMap)
+                settings.Update("SiteMap", Project.SiteMap)
             Catch ex As Exception
-                sof.SectionElement = "configuration//HtmlHelp"
-                sof.Add("SiteMap", Project.SiteMap, "", "")
+                settings.SectionElement = "configuration//HtmlHelp"
+                settings.Add("SiteMap", Project.SiteMap, "", "")
             End Try
 
 
             ' Далее будет рабочая секция, нужно сделать явное присваивление секции.
-            sof.APPSETTINGS_ELEMENT = "configuration//Word2Help"
+            settings.APPSETTINGS_ELEMENT = "configuration//Word2Help"
             Try
-                sof.Update("ProgramBeforeWord2Html", Project.ProgramBeforeWord2Html)
+                settings.Update("ProgramBeforeWord2Html", Project.ProgramBeforeWord2Html)
             Catch ex As Exception
-                sof.SectionElement = "configuration//Word2Help"
-                sof.Add("ProgramBeforeWord2Html", Project.ProgramBeforeWord2Html, "", "")
+                settings.SectionElement = "configuration//Word2Help"
+                settings.Add("ProgramBeforeWord2Html", Project.ProgramBeforeWord2Html, "", "")
             End Try
-            sof.Update("ProgramAfterWord2Html", Project.ProgramAfterWord2Html)
-            sof.Update("ProgramAfterHtml2Htmls", Project.ProgramAfterHtml2Htmls)
-            sof.Update("ProgramAfterBackHomeNext", Project.ProgramAfterBackHome)
-            sof.Update("ProgramAfterBuildChmFiles", Project.ProgramAfterBuildChmFiles)
-            sof.Update("ProgramAfterChmCompilation", Project.ProgramAfterChmCompilation)
+            settings.Update("ProgramAfterWord2Html", Project.ProgramAfterWord2Html)
+            settings.Update("ProgramAfterHtml2Htmls", Project.ProgramAfterHtml2Htmls)
+            settings.Update("ProgramAfterBackHomeNext", Project.ProgramAfterBackHome)
+            settings.Update("ProgramAfterBuildChmFiles", Project.ProgramAfterBuildChmFiles)
+            settings.Update("ProgramAfterChmCompilation", Project.ProgramAfterChmCompilation)
 
 
             ' Далее будет рабочая секция, нужно сделать явное присваивление секции.
-            sof.APPSETTINGS_ELEMENT = "configuration//WordHtmlToHtmls"
-            sof.Update("HeaderNavigation", Project.HeaderNavigation)
-            sof.Update("FooterNavigation", Project.FooterNavigation)
+            settings.APPSETTINGS_ELEMENT = "configuration//WordHtmlToHtmls"
+            settings.Update("HeaderNavigation", Project.HeaderNavigation)
+            settings.Update("FooterNavigation", Project.FooterNavigation)
             Try
-                sof.Update("LengthFileName", CStr(Project.LengthFileName))
+                settings.Update("LengthFileName", CStr(Project.LengthFileName))
             Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
-                sof.Add("LengthFileName", CStr(Project.LengthFileName), "", "")
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.Add("LengthFileName", CStr(Project.LengthFileName), "", "")
             End Try
             Try
-                sof.Update("PageCoding", CStr(Project.PageCoding))
+                settings.Update("PageCoding", CStr(Project.PageCoding))
             Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
-                sof.Add("PageCoding", CStr(Project.PageCoding), "", "")
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.Add("PageCoding", CStr(Project.PageCoding), "", "")
             End Try
-            sof.Update("AliasHhp", CStr(Project.AliasHhp))
+            settings.Update("AliasHhp", CStr(Project.AliasHhp))
             Try
-                sof.Update("SpanTag", CStr(Project.SpanTag))
+                settings.Update("SpanTag", CStr(Project.SpanTag))
             Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
-                sof.Add("SpanTag", CStr(Project.SpanTag), "", "")
-            End Try
-            Try
-                sof.Update("LengthNodeName", CStr(Project.LengthNodeName))
-            Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
-                sof.Add("LengthNodeName", CStr(Project.LengthNodeName), "", "")
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.Add("SpanTag", CStr(Project.SpanTag), "", "")
             End Try
             Try
-                sof.Update("SpaceReplace", Project.SpaceReplace)
+                settings.Update("LengthNodeName", CStr(Project.LengthNodeName))
             Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
-                sof.Add("SpaceReplace", Project.SpaceReplace, "", "")
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.Add("LengthNodeName", CStr(Project.LengthNodeName), "", "")
             End Try
             Try
-                sof.Update("ThumbHeight", Project.ThumbHeight)
+                settings.Update("SpaceReplace", Project.SpaceReplace)
             Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.Add("SpaceReplace", Project.SpaceReplace, "", "")
+            End Try
+            Try
+                settings.Update("ThumbHeight", Project.ThumbHeight)
+            Catch ex As Exception
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
                 ' A missing ThumbHeight is added with the fixed value 75, not the grid value.
-                sof.Add("ThumbHeight", "75", "", "")
+                settings.Add("ThumbHeight", "75", "", "")
             End Try
 
             ' Создаём тэг если его нет, для старых проектов.
             Try
-                sof.Update("HtmlTemplate", Project.HtmlTemplate)
+                settings.Update("HtmlTemplate", Project.HtmlTemplate)
             Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
                 ' A missing HtmlTemplate or StyleReplacement key is added empty, not with the grid
                 ' value.
-                sof.Add("HtmlTemplate", "", "", "")
+                settings.Add("HtmlTemplate", "", "", "")
             End Try
 
             ' Создаём тэг если его нет, для старых проектов.
             Try
-                sof.Update("StyleReplacement", Project.StyleReplacement)
+                settings.Update("StyleReplacement", Project.StyleReplacement)
             Catch ex As Exception
-                sof.SectionElement = "configuration//WordHtmlToHtmls"
-                sof.Add("StyleReplacement", "", "", "")
+                settings.SectionElement = "configuration//WordHtmlToHtmls"
+                settings.Add("StyleReplacement", "", "", "")
             End Try
 
             ' Далее будет рабочая секция, нужно сделать явное присваивление секции.
-            sof.APPSETTINGS_ELEMENT = "configuration//BackHomeNext"
-            sof.Update("Next", Project.Next)
-            sof.Update("Back", Project.Back)
-            sof.Update("Home", Project.Home)
-            sof.Update("NextTip", Project.NextTip)
-            sof.Update("BackTip", Project.BackTip)
-            sof.Update("HomeTip", Project.HomeTip)
-            sof.Update("HeaderOn", CStr(Project.HeaderOn))
-            sof.Update("FooterOn", CStr(Project.FooterOn))
-            sof.Update("HeaderFile", Project.HeaderFile)
-            sof.Update("FooterFile", Project.FooterFile)
-            sof.Update("RelativePathToCss", Project.RelativePathToCss)
+            settings.APPSETTINGS_ELEMENT = "configuration//BackHomeNext"
+            settings.Update("Next", Project.Next)
+            settings.Update("Back", Project.Back)
+            settings.Update("Home", Project.Home)
+            settings.Update("NextTip", Project.NextTip)
+            settings.Update("BackTip", Project.BackTip)
+            settings.Update("HomeTip", Project.HomeTip)
+            settings.Update("HeaderOn", CStr(Project.HeaderOn))
+            settings.Update("FooterOn", CStr(Project.FooterOn))
+            settings.Update("HeaderFile", Project.HeaderFile)
+            settings.Update("FooterFile", Project.FooterFile)
+            settings.Update("RelativePathToCss", Project.RelativePathToCss)
             Try
-                sof.Update("Navigation", CStr(Project.Navigation))
+                settings.Update("Navigation", CStr(Project.Navigation))
             Catch ex As Exception
-                sof.SectionElement = "configuration//BackHomeNext"
-                sof.Add("Navigation", CStr(Project.Navigation), "", "")
+                settings.SectionElement = "configuration//BackHomeNext"
+                settings.Add("Navigation", CStr(Project.Navigation), "", "")
             End Try
 
             ' Секция Help3: ключи создаются, если их нет.
-            sof.APPSETTINGS_ELEMENT = "configuration//Help3"
+            settings.APPSETTINGS_ELEMENT = "configuration//Help3"
             Try
-                sof.Update("Branding", CStr(Project.Branding))
+                settings.Update("Branding", CStr(Project.Branding))
             Catch ex As Exception
-                sof.SectionElement = "configuration//Help3"
-                sof.Add("Branding", CStr(Project.Branding), "", "")
+                settings.SectionElement = "configuration//Help3"
+                settings.Add("Branding", CStr(Project.Branding), "", "")
             End Try
             Try
-                sof.Update("Version", Project.Version)
+                settings.Update("Version", Project.Version)
             Catch ex As Exception
-                sof.SectionElement = "configuration//Help3"
-                sof.Add("Version", Project.Version, "", "")
+                settings.SectionElement = "configuration//Help3"
+                settings.Add("Version", Project.Version, "", "")
             End Try
             Try
-                sof.Update("Vendor", Project.Vendor)
+                settings.Update("Vendor", Project.Vendor)
             Catch ex As Exception
-                sof.SectionElement = "configuration//Help3"
-                sof.Add("Vendor", Project.Vendor, "", "")
+                settings.SectionElement = "configuration//Help3"
+                settings.Add("Vendor", Project.Vendor, "", "")
             End Try
             Try
-                sof.Update("Product", Project.Product)
+                settings.Update("Product", Project.Product)
             Catch ex As Exception
-                sof.SectionElement = "configuration//Help3"
-                sof.Add("Product", Project.Product, "", "")
+                settings.SectionElement = "configuration//Help3"
+                settings.Add("Product", Project.Product, "", "")
             End Try
 
-            ' Project.IsDirty is cleared only after sof.Save returns without an exception.
-            sof.Save()
+            ' Project.IsDirty is cleared only after settings.Save returns without an exception.
+            settings.Save()
             Project.IsDirty = False
         Catch ex As Exception
             Dim currMethodName As String = System.Reflection.MethodBase.GetCurrentMethod().Name

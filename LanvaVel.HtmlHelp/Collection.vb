@@ -174,17 +174,17 @@ Public Class Collection
 
             ' CollectionMaster.chm was deleted just above, so this *.chm listing cannot merge the
             ' collection's own earlier output into itself.
-            Dim items = New ArrayList
-            GetFilesListRecursion(projectPath, items, IsRecursion.No, "*.chm", "")
+            Dim chmFiles = New ArrayList
+            GetFilesListRecursion(projectPath, chmFiles, IsRecursion.No, "*.chm", "")
 
             Dim i As Integer
-            For i = 0 To items.Count - 1
+            For i = 0 To chmFiles.Count - 1
                 ' The merge list takes every listed file before empty entries are removed, so it
                 ' is not limited to the filtered topics.
-                hhp &= Path.GetFileName(items(i).ToString) & Environment.NewLine
+                hhp &= Path.GetFileName(chmFiles(i).ToString) & Environment.NewLine
             Next
 
-            Dim newListTopics = EvlevikRetail.Common.Helper.Strings.RemoveEmptyLinesFromArray(EvlevikRetail.Common.Helper.Strings.ArrayListToArray(items), False)
+            Dim newListTopics = EvlevikRetail.Common.Helper.Strings.RemoveEmptyLinesFromArray(EvlevikRetail.Common.Helper.Strings.ArrayListToArray(chmFiles), False)
 
             ' This error is raised inside the Try, so it reaches the caller wrapped with the
             ' project path.
@@ -216,14 +216,14 @@ Public Class Collection
             hhc = hhc.Replace("HhcElements", hhcElementsResult)
 
             ' --- Create project html ---
-            Dim items2 = New ArrayList
-            GetFilesListByFilter(projectPath, items2, IsRecursion.No, ".htm*", "", "", True)
+            Dim htmlFiles = New ArrayList
+            GetFilesListByFilter(projectPath, htmlFiles, IsRecursion.No, ".htm*", "", "", True)
 
             defaultTopic = ""
             ' The first .htm* file in the folder becomes the start page. On a later run, a
             ' CollectionMaster.htm written earlier is found here.
-            If items2 IsNot Nothing AndAlso items2.Count <> 0 Then
-                defaultTopic = Path.GetFileName(items2(0).ToString)
+            If htmlFiles IsNot Nothing AndAlso htmlFiles.Count <> 0 Then
+                defaultTopic = Path.GetFileName(htmlFiles(0).ToString)
             End If
 
             ' Check exist default topic in project files

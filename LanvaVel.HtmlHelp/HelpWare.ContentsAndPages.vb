@@ -19,19 +19,19 @@ Partial Public Class HelpWare
 
             ' Walks up from the url to the root, prefixing ht's value for each folder. Example:
             ' a\b\c.htm yields ht("\")/ht("\a")/ht("\a\b") and level "2".
-            Dim value As String = "\" & url.TrimStart("\"c), fname As String = "", kol As Integer, arr() As String, i As Integer
+            Dim value As String = "\" & url.TrimStart("\"c), valuePath As String = "", lastIndex As Integer, arr() As String, i As Integer
             arr = url.Split("\"c)
-            kol = arr.Count - 1
-            For i = 0 To kol
+            lastIndex = arr.Count - 1
+            For i = 0 To lastIndex
                 value = Replace(Path.GetDirectoryName(value), "/", "\")
                 ' GetDirectoryName of the root returns Nothing, which equals "" here, so the root
                 ' key becomes "\".
                 If value = "" Then value = "\"
                 ' A key missing from ht adds an empty segment.
-                fname = ht.Item(value) & "/" & fname ' for Aspx pages
+                valuePath = ht.Item(value) & "/" & valuePath ' for Aspx pages
             Next
             level = (arr.Count() - 1).ToString()
-            Return fname.Trim("/"c)
+            Return valuePath.Trim("/"c)
         Catch ex As Exception
             Dim st As String = System.Reflection.MethodBase.GetCurrentMethod().Name
             Throw New Exception(StringsEn.ErrorIn & st & " " & vbNewLine & StringsEn.ErrorDetails & vbNewLine & _

@@ -59,7 +59,7 @@ Public Class WordHtmlToHtmls
     Private spanTag As Boolean
     Private footerNavigation As String
     Private body As String
-    Private en As String
+    Private langId As String
     Private chmCaption As String
     ''' <summary>
     ''' new
@@ -130,7 +130,7 @@ Public Class WordHtmlToHtmls
             If Common.Project.HtmlTemplate <> "" AndAlso Common.Project.HtmlTemplate.IndexOf("varContent") > 0 Then
                 Me.htmlTemp = Common.Project.HtmlTemplate
             End If
-            en = Common.Project.LangId
+            langId = Common.Project.LangId
             chmCaption = Common.Project.ChmCaption
         Catch ex As Exception
         End Try
@@ -355,13 +355,13 @@ Public Class WordHtmlToHtmls
                 ' For exports whose generator meta tag matches this text, png, jpg and gif files
                 ' chosen by GetFilesListByFilter are copied flat into the project root.
                 If sHtml.IndexOf("CONTENT=""LibreOffice ") > 100 Then
-                    Dim arrListFiles2 As ArrayList = New ArrayList, fileNameWithoutExtension As String = IO.Path.GetFileNameWithoutExtension(htmlFileName), str3 As String = "", index As Integer
-                    EvlevikRetail.Common.IO.FilesAndDir.GetFilesListByFilter(IO.Path.GetDirectoryName(htmlFileName), arrListFiles2, 0, "*.png *.jpg *.gif", str3, fileNameWithoutExtension, True)
+                    Dim pictureFiles As ArrayList = New ArrayList, fileNameWithoutExtension As String = IO.Path.GetFileNameWithoutExtension(htmlFileName), str3 As String = "", index As Integer
+                    EvlevikRetail.Common.IO.FilesAndDir.GetFilesListByFilter(IO.Path.GetDirectoryName(htmlFileName), pictureFiles, 0, "*.png *.jpg *.gif", str3, fileNameWithoutExtension, True)
                     index = 0
-                    Dim lastIndex As Integer = (arrListFiles2.Count - 1)
+                    Dim lastIndex As Integer = (pictureFiles.Count - 1)
                     index = 0
                     Do While (index <= lastIndex)
-                        FileCopy(CStr(arrListFiles2.Item(index)), (Me.m_projectPath & "\" & IO.Path.GetFileName(CStr(arrListFiles2.Item(index)))))
+                        FileCopy(CStr(pictureFiles.Item(index)), (Me.m_projectPath & "\" & IO.Path.GetFileName(CStr(pictureFiles.Item(index)))))
                         index = (index + 1)
 
                     Loop
@@ -950,7 +950,7 @@ Public Class WordHtmlToHtmls
             End If
 
 
-            If en = "1049 Russian (Russian Federation)" Then
+            If langId = "1049 Russian (Russian Federation)" Then
                 If Not (arrSrc Is Nothing) AndAlso arrSrc.Count > 0 Then html = html.Replace(CStr(arrSrc(0)), Common.sweeptoggle)
 
             Else
